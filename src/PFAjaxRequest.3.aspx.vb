@@ -72,7 +72,7 @@ Partial Class PFAjaxRequest
                     ' which means patients still admitted.
                     dtInpatientList = objPatientFeedBack.GetInPatientListFrontDesk(FromDate, _
                                                 "AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & ToDate.ToString("dd/MM/yyyy", _
-                                                 Globalization.CultureInfo.InvariantCulture) _
+                                                 System.Globalization.CultureInfo.InvariantCulture) _
                                                 & "',  'dd/MM/yyyy') AND IPADMISS.IPD_DISC is null AND IPADMISS.IPC_STATUS is null")
                     strHTML.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
                     strHTML.AppendLine("   <h1>In Patients List</h1>")
@@ -175,7 +175,7 @@ Partial Class PFAjaxRequest
                     ' does not test the discharge date or the admission date.
                     dtInpatientList = objPatientFeedBack.GetInPatientListFrontDesk(FromDate, _
                                                 "AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & ToDate.ToString("dd/MM/yyyy", _
-                                                 Globalization.CultureInfo.InvariantCulture) _
+                                                 System.Globalization.CultureInfo.InvariantCulture) _
                                                 & "',  'dd/MM/yyyy')) ")
                     strHTML.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
                     strHTML.AppendLine("   <h1>Discharge Requested In Patients List</h1>")

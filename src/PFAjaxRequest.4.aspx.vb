@@ -1,5 +1,5 @@
-Imports Cylaza.Sysatro.CAS.Core
-Imports Cylaza.Sysatro.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
 Imports System.Text.RegularExpressions
 Imports System.Data.SqlClient
 Imports System.Web
@@ -11,10 +11,6 @@ Imports System.Web.Services.WebService
 
 Partial Class PFAjaxRequest
     Inherits System.Web.UI.Page
-
-    Private Shared Function JsArg(ByVal value As Object) As String
-        Return HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(Convert.ToString(value)))
-    End Function
 
     Private Shared Function HighlightWord(ByVal text As String, ByVal pattern As String, ByVal sWord As String) As String
         Dim sb As New System.Text.StringBuilder
@@ -32,7 +28,7 @@ Partial Class PFAjaxRequest
 
     Private Sub GetTVRegionDetails(ByVal sWord As String, ByVal ctrl As String)
         Dim genFun As New GenFunction
-        Dim regnBAL As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim regnBAL As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtList As New DataTable
         Dim sbList As New System.Text.StringBuilder
 
@@ -55,7 +51,7 @@ Partial Class PFAjaxRequest
 
     Private Sub GetTVDistrict(ByVal sWord As String, ByVal ctrl As String)
         Dim genFun As New GenFunction
-        Dim regnBAL As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim regnBAL As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtList As New DataTable
         Dim sbList As New System.Text.StringBuilder
 
@@ -81,7 +77,7 @@ Partial Class PFAjaxRequest
 #Region " Customer and Agent "
     Private Sub GetOccupation(ByVal sWord As String, ByVal ctrl As String)
         Dim genFun As New GenFunction
-        Dim regnBAL As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim regnBAL As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtList As New DataTable
         Dim sbList As New System.Text.StringBuilder
 
@@ -104,7 +100,7 @@ Partial Class PFAjaxRequest
     End Sub
     Private Sub GetBloodGroup(ByVal sWord As String, ByVal ctrl As String)
         Dim genFun As New GenFunction
-        Dim regnBAL As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim regnBAL As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtList As New DataTable
         Dim sbList As New System.Text.StringBuilder
 
@@ -126,7 +122,7 @@ Partial Class PFAjaxRequest
     End Sub
     Private Sub GetAgent(ByVal sWord As String)
         Dim genFun As New GenFunction
-        Dim regnBAL As New Cylaza.Sysatro.CAS.Domain.RegistrationBLL
+        Dim regnBAL As New Cylaza.Mediware.CAS.Domain.RegistrationBLL
         Dim dtList As New DataTable
         Dim sbList As New System.Text.StringBuilder
 
@@ -155,8 +151,8 @@ Partial Class PFAjaxRequest
 
         Dim genFn As New GenFunction
         Dim dtlist As New DataTable
-        Dim _hospitalDto As Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
-        Dim _patientBAL As Cylaza.Sysatro.CAS.Domain.PatientBLL
+        Dim _hospitalDto As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+        Dim _patientBAL As Cylaza.Mediware.CAS.Domain.PatientBLL
         Dim _ObjBLLSettings As SettingsBLL
         Dim strWhere As String
         Dim Rcount As Integer
@@ -273,7 +269,7 @@ Partial Class PFAjaxRequest
 
     Private Sub GetTaxes(ByVal sWord As String, ByVal ctrlId As String)
         Dim genFun As New GenFunction
-        Dim HospitalBAL As New Cylaza.Sysatro.CAS.Domain.HospitalBLL
+        Dim HospitalBAL As New Cylaza.Mediware.CAS.Domain.HospitalBLL
         Dim dtList As New DataTable
         Dim sbList As New System.Text.StringBuilder
 

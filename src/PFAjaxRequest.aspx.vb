@@ -922,14 +922,5 @@ Partial Public Class PFAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Convert.ToString turns DBNull and Nothing into an empty string, so callers can pass raw row
-    ''' fields without null checks. The encoded text is placed inside single-quoted attributes as
-    ''' well as element content, so the encoding must cover the apostrophe as well as angle
-    ''' brackets, ampersands and double quotes.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
 #End Region
 End Class

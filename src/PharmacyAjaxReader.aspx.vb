@@ -4,8 +4,8 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Web
 Imports System.Web.Script.Serialization
-Imports Cylaza.Sysatro.CAS.Domain
-Imports Cylaza.Sysatro.CAS.Core
+Imports Cylaza.Mediware.CAS.Domain
+Imports Cylaza.Mediware.CAS.Core
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports System.Web.UI
@@ -23,7 +23,7 @@ Partial Class PFAjaxRequest
 
     Private Sub FB_GetActionPendingList(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional Group As String = "", Optional ByVal chkActionPending As String = "")
         Dim genFun As New GenFunction
-        Dim ucIp As Cylaza.Sysatro.CAS.Core.HospitalSettingsDto
+        Dim ucIp As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim PIpBLL As OutPatientBLL
         Dim discPenBll As PatientFeedBackBLL = New PatientFeedBackBLL
         Dim sb = New System.Text.StringBuilder

@@ -519,15 +519,6 @@ Partial Public Class PFAjaxRequest
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Concatenating with "" turns Nothing or DBNull into an empty string, so null columns render
-    ''' as empty cells. The result is HTML-encoded so stored text cannot add tags or end the quoted
-    ''' attributes it is placed in.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Dim text As String = CStr("" & value)
-        Return System.Web.HttpUtility.HtmlEncode(text)
-    End Function
 
 #End Region
 

@@ -13,14 +13,6 @@ Partial Class PFAjaxRequest
     Implements System.Web.SessionState.IRequiresSessionState
 
     ''' <summary>
-    ''' Convert.ToString turns Nothing and DBNull into an empty string before encoding. Every
-    ''' database value placed in cell text or in a single-quoted attribute goes through this.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(Convert.ToString(value))
-    End Function
-
-    ''' <summary>
     ''' Builds a WHERE clause from the filters, loads the matching bills and writes HTML straight to
     ''' the response. Mode "S" gives a plain grid. Any other mode gives the dashboard grid with edit
     ''' and print buttons, plus the summary panel.

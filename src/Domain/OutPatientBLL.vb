@@ -1,0 +1,4 @@
+Namespace Cylaza.Mediware.CAS.Domain
+    Public Class OutPatientBLL
+    End Class
+End Namespace
