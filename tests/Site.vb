@@ -25,7 +25,8 @@ Public Module Site
 
     ''' <summary>Runs SQL on the site's database (the database stand-in that ./run.sh test starts).</summary>
     Public Sub Sql(statement As String)
-        Using con As New MySqlConnection("Server=127.0.0.1;Port=3306;Database=cas;User ID=cas;Password=cas")
+        Dim port As String = If(Environment.GetEnvironmentVariable("DB_PORT"), "3306")
+        Using con As New MySqlConnection($"Server=127.0.0.1;Port={port};Database=cas;User ID=cas;Password=cas")
             con.Open()
             Using cmd As New MySqlCommand(statement, con)
                 cmd.ExecuteNonQuery()
