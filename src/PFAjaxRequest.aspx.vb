@@ -719,7 +719,7 @@ Partial Public Class PFAjaxRequest
                                     sb.AppendLine("<td></td>")
                                 Else
                                     Letter = "data-apbkslno='" & HtmlText(DRApp("APBK_SLNO")) & "' "
-                                    If CType(ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And GenFun.GetDateString(DRApp("APBK_APPDATE"), "dd/MM/yyyy") <= GenFun.GetDateString(Date.Today, "dd/MM/yyyy") Then
+                                    If CType(ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And CDate(DRApp("APBK_APPDATE")).Date <= Date.Today Then
                                         sb.AppendLine("<td><img src='../img/visitcancel.png'  alt='' id='btnCancel'  value='Cancel Visit' " & Letter & " class='NewButton' style='display:inline;margin-top: 1px;' title='Visit Cancel' /></td>")
                                     Else
                                         sb.AppendLine("<td>&nbsp;&nbsp;</td>")
