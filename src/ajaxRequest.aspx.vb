@@ -53,7 +53,7 @@ Public Partial Class PFAjaxRequest
         Dim mhcomm_todate As Date
         Dim i As Integer = 0
 
-        Dim objHosSets As New HospitalSettingsDto
+        Dim objHosSets As HospitalSettingsDto = (New SettingsBLL).GetHospitalSettings()
         Try
             sb.AppendLine("<div id='DivDashBoardIP' class='LGShadow' style='width:99%;'>")
             ' Both dates are read as dd/MM/yyyy, so the page must send them in that order.
@@ -148,7 +148,7 @@ Public Partial Class PFAjaxRequest
         Dim mhcomm_fromdate As Date
         Dim mhcomm_todate As Date
         Dim i As Integer = 0
-        Dim objHosSets As New HospitalSettingsDto
+        Dim objHosSets As HospitalSettingsDto = (New SettingsBLL).GetHospitalSettings()
         Try
             sb.AppendLine("<div id='DivDashBoardIP' class='LGShadow' style='width: 100% !important;box-sizing:border-box;padding:0px;margin:0px;margin-top:3px;'>")
             objGenFunc.ConvertToDate(Fdate, mhcomm_fromdate, "dd/MM/yyyy")
