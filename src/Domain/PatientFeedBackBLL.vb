@@ -12,8 +12,12 @@ Namespace Cylaza.Mediware.CAS.Domain
             Throw New NotImplementedException()
         End Function
 
+        ''' <summary>
+        ''' Feedback options (PFOP_SLNO, PFC_OPTION) that meet condition, a predicate appended as
+        ''' given after WHERE, in option order.
+        ''' </summary>
         Public Function GetOptions(ByVal condition As String) As DataTable
-            Throw New NotImplementedException()
+            Return DataAccess.GetDataTable("SELECT PFOP_SLNO, PFC_OPTION FROM PFOPTION WHERE " & condition & " ORDER BY PFC_OPTION")
         End Function
     End Class
 End Namespace
