@@ -179,6 +179,7 @@ CREATE TABLE OPCONSREFUND (
     OPC_SLNO VARCHAR2(20),
     RON_NETAMT NUMBER(12,2),
     ROC_CANCEL VARCHAR2(1)
+);
 
 -- Registration and master look-ups: regions, nationality, occupation, blood group, agent, tax,
 -- scheme, TPA, department, customer, insurance, insurance organisation, employee, feedback option.
