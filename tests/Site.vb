@@ -17,9 +17,12 @@ Public Module Site
         Client.GetStringAsync($"{BaseUrl}/SignIn.axd?UserCode={userCode}&UserName={userName}&HoCode={hoCode}&OPDcode={opdCode}").Wait()
     End Sub
 
-    ''' <summary>Signs in as the default user, then GETs PFAjaxRequest.aspx with the query.</summary>
-    Public Function Page(query As String) As String
-        SignIn()
+    ''' <summary>
+    ''' Signs in as the default user, then GETs PFAjaxRequest.aspx with the query; with signInFirst False
+    ''' it keeps the user signed in last (see SignIn).
+    ''' </summary>
+    Public Function Page(query As String, Optional signInFirst As Boolean = True) As String
+        If signInFirst Then SignIn()
         Return Client.GetStringAsync($"{BaseUrl}/PFAjaxRequest.aspx?{query}").Result
     End Function
 
