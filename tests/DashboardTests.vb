@@ -7,7 +7,7 @@ Public Class DashboardTests
     ''' <summary>Signs in as userCode at hospital HA, OPD OA1, and GETs the page.</summary>
     Private Shared Function AsUser(userCode As String, query As String) As String
         SignIn(userCode:=userCode, hoCode:="HA", opdCode:="OA1")
-        Return PageAsSignedIn(query)
+        Return Page(query, False)
     End Function
 
     ''' <summary>The figure the summary panel shows above the note.</summary>

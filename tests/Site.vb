@@ -26,11 +26,6 @@ Public Module Site
         Return Client.GetStringAsync($"{BaseUrl}/PFAjaxRequest.aspx?{query}").Result
     End Function
 
-    ''' <summary>GETs PFAjaxRequest.aspx with the query as the user who signed in last (see SignIn).</summary>
-    Public Function PageAsSignedIn(query As String) As String
-        Return Client.GetStringAsync($"{BaseUrl}/PFAjaxRequest.aspx?{query}").Result
-    End Function
-
     ''' <summary>Runs SQL on the site's database (the database stand-in that ./run.sh test starts).</summary>
     Public Sub Sql(statement As String)
         Dim port As String = If(Environment.GetEnvironmentVariable("DB_PORT"), "3306")
