@@ -12,10 +12,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim sql As String = "SELECT TALUK.TK_CODE, TALUK.TKC_DESC, DISTRICT.DT_CODE, DISTRICT.DT_DESC, STATE.ST_CODE, STATE.ST_DESC" & _
                 " FROM TALUK, DISTRICT, STATE WHERE TALUK.DT_CODE = DISTRICT.DT_CODE AND DISTRICT.ST_CODE = STATE.ST_CODE" & _
                 " AND UPPER(TALUK.TKC_DESC) LIKE '%' || UPPER(?) || '%' ORDER BY TALUK.TKC_DESC"
-            If count > 0 Then
-                Return DataAccess.GetDataTable(sql & " FETCH FIRST ? ROWS ONLY", sWord, count)
-            End If
-            Return DataAccess.GetDataTable(sql, sWord)
+            Return GetFirstRows(sql, count, sWord)
         End Function
 
         ''' <summary>
@@ -33,11 +30,7 @@ Namespace Cylaza.Mediware.CAS.Domain
                 values.Add(tkCode)
             End If
             sql &= " ORDER BY REGION.RGC_DESC"
-            If count > 0 Then
-                sql &= " FETCH FIRST ? ROWS ONLY"
-                values.Add(count)
-            End If
-            Return DataAccess.GetDataTable(sql, values.ToArray())
+            Return GetFirstRows(sql, count, values.ToArray())
         End Function
 
         ''' <summary>
@@ -49,10 +42,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Dim sql As String = "SELECT DISTRICT.DT_CODE, DISTRICT.DT_DESC, STATE.ST_CODE, STATE.ST_DESC, NATIONALITY.NC_CODE, NATIONALITY.NCC_NATION" & _
                 " FROM DISTRICT JOIN STATE ON DISTRICT.ST_CODE = STATE.ST_CODE LEFT JOIN NATIONALITY ON STATE.NC_CODE = NATIONALITY.NC_CODE" & _
                 " WHERE UPPER(DISTRICT.DT_DESC) LIKE '%' || UPPER(?) || '%' ORDER BY DISTRICT.DT_DESC"
-            If count > 0 Then
-                Return DataAccess.GetDataTable(sql & " FETCH FIRST ? ROWS ONLY", sWord, count)
-            End If
-            Return DataAccess.GetDataTable(sql, sWord)
+            Return GetFirstRows(sql, count, sWord)
         End Function
 
         ''' <summary>Occupations whose description contains sWord (any case), in description order.</summary>
@@ -121,16 +111,23 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function GetAllScheme(ByVal sWord As String, ByVal count As Integer) As DataTable
             Dim sql As String = "SELECT SC_CODE, SCC_DESC FROM SCHEME WHERE UPPER(SCC_DESC) LIKE '%' || UPPER(?) || '%' ORDER BY SCC_DESC"
-            If count > 0 Then
-                Return DataAccess.GetDataTable(sql & " FETCH FIRST ? ROWS ONLY", sWord, count)
-            End If
-            Return DataAccess.GetDataTable(sql, sWord)
+            Return GetFirstRows(sql, count, sWord)
         End Function
 
         ''' <summary>Insurance organisations whose name contains sWord (any case), in name order.</summary>
         Public Function GetInsuranceOrganisation(ByVal sWord As String) As DataTable
             Return DataAccess.GetDataTable("SELECT ORGANISATIONCODE, ORGANISATION FROM INSURANCEORGANISATION" & _
                 " WHERE UPPER(ORGANISATION) LIKE '%' || UPPER(?) || '%' ORDER BY ORGANISATION", sWord)
+        End Function
+        ''' <summary>
+        ''' Runs the ordered search sql with its values, keeping the first count rows, or all of them
+        ''' when count is 0.
+        ''' </summary>
+        Private Shared Function GetFirstRows(ByVal sql As String, ByVal count As Integer, ByVal ParamArray values() As Object) As DataTable
+            If count > 0 Then
+                Return DataAccess.GetDataTable(sql & " FETCH FIRST ? ROWS ONLY", values.Concat({CObj(count)}).ToArray())
+            End If
+            Return DataAccess.GetDataTable(sql, values)
         End Function
     End Class
 End Namespace
