@@ -119,6 +119,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return DataAccess.GetDataTable("SELECT ORGANISATIONCODE, ORGANISATION FROM INSURANCEORGANISATION" & _
                 " WHERE UPPER(ORGANISATION) LIKE '%' || UPPER(?) || '%' ORDER BY ORGANISATION", sWord)
         End Function
+
         ''' <summary>
         ''' Runs the ordered search sql with its values, keeping the first count rows, or all of them
         ''' when count is 0.
