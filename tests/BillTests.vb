@@ -90,6 +90,7 @@ Public Class BillTests
         Assert.Contains(">BUSER</td>", html)
         Assert.Contains("> Cancelled </td>", html)
         Assert.Contains("src='/Photos//PatientPhoto/b1.jpg'", html)
+        Assert.Contains("Mr. BRAVO ANIL</td>", html)
     End Sub
 
     <Fact>
@@ -104,6 +105,7 @@ Public Class BillTests
         Assert.Contains("<td> Complimentary </td>", html)
         Assert.Contains("> Unsettled </td>", html)
         Assert.Contains("src='/Photos//PatientPhoto/b1.jpg'", html)
+        Assert.Contains("Ms. BETA MARY</td>", html)
         Assert.Contains("No Bills Found", Page($"Action=OP_BillingRefundList&mhcode=BH1&Fdate={Today}&Tdate={Yesterday}"))
     End Sub
 

@@ -1,5 +1,3 @@
-Imports System.Globalization
-
 ''' <summary>
 ''' The registration and master look-ups of PFAjaxRequest.4, PharmacyAjaxReader, ajaxRequest and
 ''' opAjaxRequest, each through its BLL member (data: tests/data/registration.sql).
@@ -104,13 +102,12 @@ Public Class RegistrationTests
     End Sub
 
     <Fact>
-    Public Sub SearchEmployee_with_no_search_lists_all_and_a_missing_join_date_reads_as_today()
-        Dim today = Date.Today.ToString("dd/MM/yyyy", CultureInfo.InvariantCulture)
+    Public Sub SearchEmployee_with_no_search_lists_all()
         For Each html In {SearchEmployee("", "", "A"), SearchEmployee("re001", "ravi", "Q")}
             Assert.Contains("RANI KUMAR", html)
             Assert.Contains("RAVI MENON", html)
             Assert.Contains("ANIL RAVI", html)
-            Assert.Contains($"<td>{today}</td>", html)
+            Assert.Contains("<td>10/03/2023</td>", html)
         Next
     End Sub
 

@@ -2,14 +2,11 @@ Namespace Cylaza.Mediware.CAS.Domain
     Public Class HouseKeepingBLL
         ''' <summary>
         ''' Employee codes and names (EMPCODE, EMPNAME) from the employee master, named EMPMASTER in
-        ''' the query, in name order; only the employee empCode unless it is ""; condition is appended
-        ''' as given (terms that start with AND). moduleCode names the calling module and narrows nothing.
+        ''' the query, in name order; condition is appended as given (terms that start with AND).
+        ''' moduleCode names the calling module and narrows nothing.
         ''' </summary>
         Public Function GetEmployee(ByVal moduleCode As String, ByVal empCode As String, ByVal condition As String) As DataTable
             Dim sql As String = "SELECT EMPMASTER.EM_CODE AS EMPCODE, EMPMASTER.EMC_NAME AS EMPNAME FROM EMPLOYMAST EMPMASTER WHERE 1 = 1"
-            If empCode <> "" Then
-                Return DataAccess.GetDataTable(sql & " AND EMPMASTER.EM_CODE = ? " & condition & " ORDER BY EMPMASTER.EMC_NAME", empCode)
-            End If
             Return DataAccess.GetDataTable(sql & " " & condition & " ORDER BY EMPMASTER.EMC_NAME")
         End Function
     End Class

@@ -17,20 +17,13 @@ Namespace Cylaza.Mediware.CAS.Domain
 
         ''' <summary>
         ''' Regions whose description contains sWord (any case), with their pin, taluk, district and
-        ''' state, in description order; only those of the taluk tkCode unless it is ""; at most count
-        ''' rows, or all of them when count is 0.
+        ''' state, in description order; at most count rows, or all of them when count is 0.
         ''' </summary>
         Public Function GetRegionDetails(ByVal sWord As String, ByVal tkCode As String, ByVal count As Integer) As DataTable
             Dim sql As String = "SELECT REGION.RG_CODE, REGION.RGC_DESC, REGION.RGC_PIN, TALUK.TK_CODE, TALUK.TKC_DESC, DISTRICT.DT_CODE, DISTRICT.DT_DESC, STATE.ST_CODE, STATE.ST_DESC" & _
                 " FROM REGION, TALUK, DISTRICT, STATE WHERE REGION.TK_CODE = TALUK.TK_CODE AND TALUK.DT_CODE = DISTRICT.DT_CODE AND DISTRICT.ST_CODE = STATE.ST_CODE" & _
-                " AND UPPER(REGION.RGC_DESC) LIKE '%' || UPPER(?) || '%'"
-            Dim values As New List(Of Object) From {sWord}
-            If tkCode <> "" Then
-                sql &= " AND REGION.TK_CODE = ?"
-                values.Add(tkCode)
-            End If
-            sql &= " ORDER BY REGION.RGC_DESC"
-            Return GetFirstRows(sql, count, values.ToArray())
+                " AND UPPER(REGION.RGC_DESC) LIKE '%' || UPPER(?) || '%' ORDER BY REGION.RGC_DESC"
+            Return GetFirstRows(sql, count, sWord)
         End Function
 
         ''' <summary>
