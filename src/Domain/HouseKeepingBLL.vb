@@ -6,8 +6,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' moduleCode names the calling module and narrows nothing.
         ''' </summary>
         Public Function GetEmployee(ByVal moduleCode As String, ByVal empCode As String, ByVal condition As String) As DataTable
-            Dim sql As String = "SELECT EMPMASTER.EM_CODE AS EMPCODE, EMPMASTER.EMC_NAME AS EMPNAME FROM EMPLOYMAST EMPMASTER WHERE 1 = 1"
-            Return DataAccess.GetDataTable(sql & " " & condition & " ORDER BY EMPMASTER.EMC_NAME")
+            Return DataAccess.GetDataTable("SELECT EMPMASTER.EM_CODE AS EMPCODE, EMPMASTER.EMC_NAME AS EMPNAME FROM EMPLOYMAST EMPMASTER" & _
+                " WHERE 1 = 1 " & condition & " ORDER BY EMPMASTER.EMC_NAME")
         End Function
     End Class
 End Namespace
