@@ -513,9 +513,9 @@ Partial Class PFAjaxRequest
 
             If (chkCompleted = "Y" And chkPending = "Y" And Type = "I") Then
                 IpCnt = dtOpCmpltd.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + dtIpCmpltd.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
-            ElseIf (chkPending = "Y") Then
+            ElseIf (chkPending = "Y" And Type = "I") Then
                 IpCnt = dtIpCmpltd.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
-            ElseIf (chkCompleted = "Y") Then
+            ElseIf (chkCompleted = "Y" And Type = "I") Then
                 IpCnt = dtOpCmpltd.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count
             End If
             ' Cancelled rows are counted from both lists: those in dtIpTotal with fb_PendStatus

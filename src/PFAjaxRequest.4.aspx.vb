@@ -17,7 +17,7 @@ Partial Class PFAjaxRequest
         Dim pos As Integer = 0
         For Each m As Match In Regex.Matches(text, pattern, RegexOptions.IgnoreCase)
             sb.Append(HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(sWord)).Append("</span>")
+            sb.Append("<span style='color:red'>").Append(HttpUtility.HtmlEncode(m.Value)).Append("</span>")
             pos = m.Index + m.Length
         Next
         sb.Append(HttpUtility.HtmlEncode(text.Substring(pos)))
@@ -38,7 +38,7 @@ Partial Class PFAjaxRequest
                 sbList.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtList.Rows
-                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertRegion('" & JsArg(row("Rg_Code")) & "','" & JsArg(row("Rgc_Desc")) & "','" & JsArg(row("Rgc_Pin")) & "','" & JsArg(row("Tk_Code")) & "','" & JsArg(row("Tkc_Desc")) & "','" & JsArg(row("Dt_Code")) & "','" & JsArg(row("Dt_Desc")) & "','" & JsArg(row("St_Code")) & "','" & JsArg(row("St_Desc")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("Rgc_Desc").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertRegion('" & JsArg(row("Rg_Code")) & "','" & JsArg(row("Rgc_Desc")) & "','" & JsArg(row("Rgc_Pin")) & "','" & JsArg(row("Tk_Code")) & "','" & JsArg(row("Tkc_Desc")) & "','" & JsArg(row("Dt_Code")) & "','" & JsArg(row("Dt_Desc")) & "','" & JsArg(row("St_Code")) & "','" & JsArg(row("St_Desc")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("Rgc_Desc").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
             If dtList.Rows.Count > 0 Then
                 sbList.AppendLine("</Ul>")
@@ -61,7 +61,7 @@ Partial Class PFAjaxRequest
                 sbList.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtList.Rows
-                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertDistrict('" & JsArg(row("Dt_Code")) & "','" & JsArg(row("Dt_Desc")) & "','" & JsArg(row("St_Code")) & "','" & JsArg(row("St_Desc")) & "','" & JsArg(row("NC_CODE")) & "','" & JsArg(row("NCC_NATION")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("Dt_Desc").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertDistrict('" & JsArg(row("Dt_Code")) & "','" & JsArg(row("Dt_Desc")) & "','" & JsArg(row("St_Code")) & "','" & JsArg(row("St_Desc")) & "','" & JsArg(row("NC_CODE")) & "','" & JsArg(row("NCC_NATION")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("Dt_Desc").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
             If dtList.Rows.Count > 0 Then
                 sbList.AppendLine("</Ul>")
@@ -88,7 +88,7 @@ Partial Class PFAjaxRequest
                 sbList.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtList.Rows
-                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertOccupation('" & JsArg(row("Occ_Desc")) & "','" & JsArg(row("Oc_Code")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("Occ_Desc").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertOccupation('" & JsArg(row("Occ_Desc")) & "','" & JsArg(row("Oc_Code")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("Occ_Desc").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
             If dtList.Rows.Count > 0 Then
                 sbList.AppendLine("</Ul>")
@@ -110,7 +110,7 @@ Partial Class PFAjaxRequest
                 sbList.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtList.Rows
-                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertBloodGroup('" & JsArg(row("BGRPNAME")) & "','" & JsArg(row("BLOODGROUPCODE")) & "','" & JsArg(row("BGC_RHTYPE")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("BGRPNAME").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertBloodGroup('" & JsArg(row("BGRPNAME")) & "','" & JsArg(row("BLOODGROUPCODE")) & "','" & JsArg(row("BGC_RHTYPE")) & "','" & JsArg(ctrl) & "');" & """" & ">" & HighlightWord(row("BGRPNAME").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
             If dtList.Rows.Count > 0 Then
                 sbList.AppendLine("</Ul>")
@@ -132,7 +132,7 @@ Partial Class PFAjaxRequest
                 sbList.AppendLine("<Ul>")
             End If
             For Each row As DataRow In dtList.Rows
-                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertAgent('" & JsArg(row("Agc_Name")) & "','" & JsArg(row("Ag_Code")) & "');" & """" & ">" & HighlightWord(row("Agc_Name").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertAgent('" & JsArg(row("Agc_Name")) & "','" & JsArg(row("Ag_Code")) & "');" & """" & ">" & HighlightWord(row("Agc_Name").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
             If dtList.Rows.Count > 0 Then
                 sbList.AppendLine("</Ul>")
@@ -241,6 +241,7 @@ Partial Class PFAjaxRequest
             End If
             sbTable.AppendLine("        </tbody></table>")
             sbTable.AppendLine("    </div>")
+            sbTable.AppendLine("</div>")
             Response.Write(sbTable.ToString())
         Catch ex As Exception
             Dim objLogFile As New GenFunction
@@ -287,7 +288,7 @@ Partial Class PFAjaxRequest
             End If
 
             For Each row As DataRow In dtList.Rows
-                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertTax('" & JsArg(row("Tx_Code")) & "','" & JsArg(row("Txc_Desc")) & "','" & JsArg(row("Txn_Salper")) & "','" & JsArg(ctrlId) & "');" & """" & ">" & HighlightWord(row("TXC_DESC").ToString(), sWord.Replace(".", "\."), sWord) & "</a></li>")
+                sbList.AppendLine("<li><a href='javascript:void(0)' onclick=" & """" & "javascript:InsertTax('" & JsArg(row("Tx_Code")) & "','" & JsArg(row("Txc_Desc")) & "','" & JsArg(row("Txn_Salper")) & "','" & JsArg(ctrlId) & "');" & """" & ">" & HighlightWord(row("TXC_DESC").ToString(), Regex.Escape(sWord), sWord) & "</a></li>")
             Next
             If dtList.Rows.Count > 0 Then
                 sbList.AppendLine("</Ul>")

@@ -130,14 +130,14 @@ GetNext:
 
                     sb.AppendLine("<tr>")
                     sb.AppendLine("<td>" & iCount & "</td>")
-                    sb.AppendLine("<td>" & .Item("fb_PtNo") & "</td>")
+                    sb.AppendLine("<td>" & HtmlText(.Item("fb_PtNo")) & "</td>")
                     sb.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='' valign='middle'>")
                     If IsDBNull(.Item("PATIENTPHOTO")) = True Then
                         sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                     Else
-                        sb.AppendLine("<img src='" & ucIp.WebImagePath & "/PatientPhoto/" & .Item("PATIENTPHOTO") & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                        sb.AppendLine("<img src='" & ucIp.WebImagePath & "/PatientPhoto/" & HtmlText(.Item("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
-                    sb.AppendLine(.Item("fb_AliasName").ToString.Replace(".", "") & ". " & .Item("fb_PtName") & "</td>")
+                    sb.AppendLine(HtmlText(.Item("fb_AliasName").ToString.Replace(".", "")) & ". " & HtmlText(.Item("fb_PtName")) & "</td>")
 
 
                     Dim Ageyr As String = ""
@@ -152,21 +152,21 @@ GetNext:
                     End If
 
                     sb.AppendLine("<td>" & Ageyr & " / " & GetGender(.Item("Sex")) & "</td>")
-                    sb.AppendLine("<td>" & .Item("fb_Type") & "</td>")
+                    sb.AppendLine("<td>" & HtmlText(.Item("fb_Type")) & "</td>")
 
                     If Type = "I" Then
-                        sb.AppendLine("<td>" & .Item("fb_IpNo") & "</td>")
+                        sb.AppendLine("<td>" & HtmlText(.Item("fb_IpNo")) & "</td>")
                     End If
 
                     If Not IsDBNull(.Item("fb_IpNo")) Then
-                        sbtn = sbtn & "data-ipno='" & .Item("fb_IpNo") & "' "
+                        sbtn = sbtn & "data-ipno='" & HtmlText(.Item("fb_IpNo")) & "' "
                     Else
                         sbtn = sbtn & "data-ipno='' "
                     End If
 
-                    sbtn = sbtn & "data-ptno='" & .Item("fb_PtNo") & "' "
-                    sbtn = sbtn & "data-formno='" & .Item("fb_formSlNo") & "' "
-                    sbtn = sbtn & "data-fbslno='" & .Item("fb_pfbSlNo") & "' "
+                    sbtn = sbtn & "data-ptno='" & HtmlText(.Item("fb_PtNo")) & "' "
+                    sbtn = sbtn & "data-formno='" & HtmlText(.Item("fb_formSlNo")) & "' "
+                    sbtn = sbtn & "data-fbslno='" & HtmlText(.Item("fb_pfbSlNo")) & "' "
                     sbtn = sbtn & "data-fbDate='" & .Item("consultOrDischDate") & "' "
 
                     sb.AppendLine("<td  ><img src='../Img/Clear.png' style='display:none' class='PLink' " & sbtn & " title='Cancel Patient Feedback'></td>")
@@ -340,7 +340,7 @@ GetNext:
         Dim pos As Integer = 0
         For Each m As Match In Regex.Matches(text, Regex.Escape(sWord), RegexOptions.IgnoreCase)
             result.Append(HttpUtility.HtmlEncode(text.Substring(pos, m.Index - pos)))
-            result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
+            result.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(m.Value) & "</span>")
             pos = m.Index + m.Length
         Next
         result.Append(HttpUtility.HtmlEncode(text.Substring(pos)))

@@ -36,11 +36,9 @@ Public Partial Class PFAjaxRequest
         Dim encodedWord As String = HttpUtility.HtmlEncode(sWord)
         ' Both the text and the search word are HTML-encoded before matching, so the match runs on
         ' the same encoded form that is sent to the browser. Regex.Escape makes characters such as
-        ' "." or "(" in the typed word match literally. The "$" is doubled because Regex.Replace
-        ' reads "$" in a replacement as a group reference, so a word "a$1" prints as "a$1". The
-        ' match ignores case, but the span shows the word as typed, so typing "mys" displays "mys"
-        ' even where the stored text reads "Mys".
-        Return System.Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(text), System.Text.RegularExpressions.Regex.Escape(encodedWord), "<span style='color:red'>" + encodedWord.Replace("$", "$$") + "</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        ' "." or "(" in the typed word match literally. The match ignores case, and the span keeps
+        ' the matched text ($0), so typing "mys" still displays the stored "Mys".
+        Return System.Text.RegularExpressions.Regex.Replace(HttpUtility.HtmlEncode(text), System.Text.RegularExpressions.Regex.Escape(encodedWord), "<span style='color:red'>$0</span>", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
     End Function
 
     Private Sub OP_BillingList(ByVal mhcode As String, ByVal Fdate As String, ByVal Tdate As String)
@@ -129,8 +127,6 @@ Public Partial Class PFAjaxRequest
             sb.AppendLine("</table>")
             sb.AppendLine("    </div>")
             sb.AppendLine(" </div>")
-            sb.AppendLine("     </div>")
-            sb.AppendLine(" </div> ")
             ' The fragment is written only here, after every row has been built. A failure partway
             ' through the loop therefore sends nothing at all rather than half a table.
             Response.Write(sb.ToString())
@@ -227,8 +223,6 @@ Public Partial Class PFAjaxRequest
             sb.AppendLine("</table>")
             sb.AppendLine("    </div>")
             sb.AppendLine(" </div>")
-            sb.AppendLine("     </div>")
-            sb.AppendLine(" </div> ")
             Response.Write(sb.ToString())
 
         Catch ex As Exception
@@ -278,7 +272,7 @@ Public Partial Class PFAjaxRequest
                 sb.AppendLine("<Ul>")
             ElseIf dtTaluk.Rows.Count = 0 And sWord = "" Then
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
             For Each drTaluk As DataRow In dtTaluk.Rows
@@ -316,7 +310,7 @@ Public Partial Class PFAjaxRequest
                 sb.AppendLine("</Ul>")
             Else
                 sb.AppendLine("<Ul>")
-                sb.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a><li>")
+                sb.AppendLine("<li><a><span id='spnError' style='color:red'>No Data Found</span></a></li>")
                 sb.AppendLine("</Ul>")
             End If
             Response.Write(sb.ToString())

@@ -34,9 +34,9 @@ Partial Class PFAjaxRequest
 
 
                 If Not String.IsNullOrEmpty(ctrlID) Then
-                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & drowItem("DPC_DESC").ToString.Replace("'", "\'").ToUpper() & "','" & drowItem("DP_CODE") & "','" & drowItem("DPC_PTNOSTARTCHAR") & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(ctrlID)) & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
+                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(drowItem("DPC_DESC").ToString.ToUpper()) & "','" & JsArg(drowItem("DP_CODE")) & "','" & JsArg(drowItem("DPC_PTNOSTARTCHAR")) & "','" & HttpUtility.HtmlAttributeEncode(HttpUtility.JavaScriptStringEncode(ctrlID)) & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
                 Else
-                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & drowItem("DPC_DESC").ToString.Replace("'", "\'").ToUpper() & "','" & drowItem("DP_CODE") & "','" & drowItem("DPC_PTNOSTARTCHAR") & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
+                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(drowItem("DPC_DESC").ToString.ToUpper()) & "','" & JsArg(drowItem("DP_CODE")) & "','" & JsArg(drowItem("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
                 End If
 
             Next
@@ -60,11 +60,11 @@ Partial Class PFAjaxRequest
             End If
             For Each drowItem As DataRow In dtDepartments.Rows
                 If sFrom.Trim = "KR" Then
-                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & drowItem("DPC_DESC").ToString.Replace("'", "\'").ToUpper() & "','" & drowItem("DP_CODE") & "','" & drowItem("DPC_PTNOSTARTCHAR") & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
+                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(drowItem("DPC_DESC").ToString.ToUpper()) & "','" & JsArg(drowItem("DP_CODE")) & "','" & JsArg(drowItem("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
                 ElseIf sFrom.Trim = "KR2" Then
-                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment2('" & drowItem("DPC_DESC").ToString.Replace("'", "\'").ToUpper() & "','" & drowItem("DP_CODE") & "','" & drowItem("DPC_PTNOSTARTCHAR") & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
+                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment2('" & JsArg(drowItem("DPC_DESC").ToString.ToUpper()) & "','" & JsArg(drowItem("DP_CODE")) & "','" & JsArg(drowItem("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
                 Else
-                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & drowItem("DPC_DESC").ToString.Replace("'", "\'").ToUpper() & "','" & drowItem("DP_CODE") & "','" & drowItem("DPC_PTNOSTARTCHAR") & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
+                    sbDeps.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertDepartment('" & JsArg(drowItem("DPC_DESC").ToString.ToUpper()) & "','" & JsArg(drowItem("DP_CODE")) & "','" & JsArg(drowItem("DPC_PTNOSTARTCHAR")) & "');"">" & HighlightMatches(drowItem("DPC_DESC").ToString(), sWord) & "</a></li>")
                 End If
             Next
             If (dtDepartments.Rows.Count > 0) Then
@@ -88,7 +88,7 @@ Partial Class PFAjaxRequest
                 sbStr.AppendLine("<Ul>")
             End If
             For Each drowItem In dtIns.Rows
-                sbStr.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInsurance('" & drowItem("in_CODE") & "','" & drowItem("inC_DESC") & "','" & drowItem("ONLVALIDTN") & "','" & drowItem("INC_COPAYDED_SPLIT") & "','" & drowItem("INC_MEMIDFORMAT") & "','" & drowItem("CUC_NAME") & "','" & drowItem("CU_CODE") & "');"">" & HighlightMatches(drowItem("inC_DESC").ToString(), sWord) & "</a></li>")
+                sbStr.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertInsurance('" & JsArg(drowItem("in_CODE")) & "','" & JsArg(drowItem("inC_DESC")) & "','" & JsArg(drowItem("ONLVALIDTN")) & "','" & JsArg(drowItem("INC_COPAYDED_SPLIT")) & "','" & JsArg(drowItem("INC_MEMIDFORMAT")) & "','" & JsArg(drowItem("CUC_NAME")) & "','" & JsArg(drowItem("CU_CODE")) & "');"">" & HighlightMatches(drowItem("inC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If (dtIns.Rows.Count > 0) Then
                 sbStr.AppendLine("</Ul>")
@@ -109,7 +109,7 @@ Partial Class PFAjaxRequest
                 sbStr.AppendLine("<Ul>")
             End If
             For Each drowItem In dtIns.Rows
-                sbStr.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertScheme('" & drowItem("SC_CODE") & "','" & drowItem("SCC_DESC") & "');"">" & HighlightMatches(drowItem("SCC_DESC").ToString(), sWord) & "</a></li>")
+                sbStr.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertScheme('" & JsArg(drowItem("SC_CODE")) & "','" & JsArg(drowItem("SCC_DESC")) & "');"">" & HighlightMatches(drowItem("SCC_DESC").ToString(), sWord) & "</a></li>")
             Next
             If (dtIns.Rows.Count > 0) Then
                 sbStr.AppendLine("</Ul>")
@@ -130,7 +130,7 @@ Partial Class PFAjaxRequest
                 sbStr.AppendLine("<Ul>")
             End If
             For Each drowItem In dtIns.Rows
-                sbStr.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertinOrganisation('" & drowItem("ORGANISATIONCODE") & "','" & drowItem("ORGANISATION") & "');"">" & HighlightMatches(drowItem("ORGANISATION").ToString(), sWord) & "</a></li>")
+                sbStr.AppendLine("<li><a href='javascript:void(0)' onclick=""javascript:InsertinOrganisation('" & JsArg(drowItem("ORGANISATIONCODE")) & "','" & JsArg(drowItem("ORGANISATION")) & "');"">" & HighlightMatches(drowItem("ORGANISATION").ToString(), sWord) & "</a></li>")
             Next
             If (dtIns.Rows.Count > 0) Then
                 sbStr.AppendLine("</Ul>")
@@ -190,7 +190,7 @@ Partial Class PFAjaxRequest
                 End If
 
                 sbRefund.AppendLine("<td  class='TAL'>" & drRefund("PT_NO") & "</td>")
-                sbRefund.AppendLine("<td  class='TAL'>" & drRefund("SAC_ALIAS") & " " & drRefund("PTC_PTNAME") & "</td>")
+                sbRefund.AppendLine("<td  class='TAL'>" & HtmlText(drRefund("SAC_ALIAS")) & " " & HtmlText(drRefund("PTC_PTNAME")) & "</td>")
                 sbRefund.AppendLine("<td class='TAR W10' >" & FormatNumber(drRefund("RON_NETAMT"), CType(decimalCount, Integer)) & "</td>")
                 If drRefund("ROC_CANCEL").ToString = "C" Then
                     sbRefund.AppendLine("<td class='TAL' style='color:red ;padding-left:10px'>" & "Cancelled" & "</td>")
@@ -219,9 +219,9 @@ Partial Class PFAjaxRequest
     Private Shared Function HighlightMatches(ByVal text As String, ByVal sWord As String) As String
         Dim sbText As New StringBuilder
         Dim lastIndex As Integer = 0
-        For Each m As Match In Regex.Matches(text, sWord.Replace(".", "\."), RegexOptions.IgnoreCase)
+        For Each m As Match In Regex.Matches(text, Regex.Escape(sWord), RegexOptions.IgnoreCase)
             sbText.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex, m.Index - lastIndex)))
-            sbText.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
+            sbText.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(m.Value) & "</span>")
             lastIndex = m.Index + m.Length
         Next
         sbText.Append(HttpUtility.HtmlEncode(text.Substring(lastIndex)))

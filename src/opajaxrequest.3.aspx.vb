@@ -153,8 +153,8 @@ Partial Class PFAjaxRequest
                     strHTML.AppendLine("<td>" + CDate(REC("OPD_DATE").ToString()).ToString("dd/MM/yyyy") + " <input id='vscslno' type='hidden'  data-vscslno='" & HtmlText(REC("OP_VISTNO")) & "' class ='noclass' /></td>")
 
                     strHTML.AppendLine("<td>" & HtmlText(REC("OP_NO")) & " <input id='opcslno' type='hidden'  data-opcslno='" & HtmlText(REC("OPC_SLNO")) & "' class ='noclass' value='" & HtmlText(REC("OPC_SLNO")) & "' />   </td>")
-                    ' This layout has no label for "I". An "I" bill, or one with no OPC_CACR, gets
-                    ' no type cell here.
+                    ' Every bill gets one type cell, empty for no OPC_CACR or an unknown code, so
+                    ' the later cells stay under their headers.
                     If Not IsDBNull(REC("OPC_CACR")) Then
                         Select Case REC("OPC_CACR").ToString
                             Case "O"
@@ -165,8 +165,13 @@ Partial Class PFAjaxRequest
                                 strHTML.AppendLine("<td> Credit </td>")
                             Case "M"
                                 strHTML.AppendLine("<td> Complimentary </td>")
+                            Case "I"
+                                strHTML.AppendLine("<td> Inpatient Credit </td>")
+                            Case Else
+                                strHTML.AppendLine("<td></td>")
                         End Select
-
+                    Else
+                        strHTML.AppendLine("<td></td>")
                     End If
                     strHTML.AppendLine("<td>" & HtmlText(REC("PT_NO")) & "</td>")
                     strHTML.AppendLine("<td style='  text-overflow: ellipsis;max-width: 150px;'  class='TAL'>" + HtmlText(REC("SAC_ALIAS").ToString.Replace(".", "")) + ". " & HtmlText(REC("PTC_PTNAME")) & "</td>")
@@ -239,7 +244,7 @@ Partial Class PFAjaxRequest
                     strHTML.AppendLine("<td style='width:5px'></td>")
                     strHTML.AppendLine("<td>" & HtmlText(REC("OP_NO")) & " <input id='opcslno' type='hidden'  data-opcslno='" & HtmlText(REC("OPC_SLNO")) & "' class ='noclass' value='" & HtmlText(REC("OPC_SLNO")) & "' />   </td>")
                     strHTML.AppendLine("<td style='width:5px'></td>")
-                    ' Unlike the "S" grid, this layout also labels "I" bills as inpatient credit.
+                    ' As in the "S" grid, every bill gets one type cell.
                     If Not IsDBNull(REC("OPC_CACR")) Then
                         Select Case REC("OPC_CACR").ToString
                             Case "O"
@@ -252,8 +257,11 @@ Partial Class PFAjaxRequest
                                 strHTML.AppendLine("<td> Complimentary </td>")
                             Case "I"
                                 strHTML.AppendLine("<td> Inpatient Credit </td>")
+                            Case Else
+                                strHTML.AppendLine("<td></td>")
                         End Select
-
+                    Else
+                        strHTML.AppendLine("<td></td>")
                     End If
                     strHTML.AppendLine("<td style='width:5px'></td>")
                     strHTML.AppendLine("<td>" & HtmlText(REC("PT_NO")) & "</td>")

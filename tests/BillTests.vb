@@ -31,6 +31,12 @@ Public Class BillTests
         Assert.Contains(">50.25</td>", html)
         Assert.Single(Regex.Matches(html, "Cancelled RowLegend"))
         Assert.Contains("No Bills !", Search("mode=S&billno=NONE"))
+        Sql("UPDATE OPBILLMAST SET OPC_CACR = 'I' WHERE OPC_SLNO = 'B3'")
+        Try
+            Assert.Matches("<td> Inpatient Credit </td>\s*<td>B0003</td>", Search("mode=S"))
+        Finally
+            Sql("UPDATE OPBILLMAST SET OPC_CACR = 'M' WHERE OPC_SLNO = 'B3'")
+        End Try
     End Sub
 
     <Fact>
@@ -105,7 +111,7 @@ Public Class BillTests
         Assert.Contains("<td> Complimentary </td>", html)
         Assert.Contains("> Unsettled </td>", html)
         Assert.Contains("src='/Photos//PatientPhoto/b1.jpg'", html)
-        Assert.Contains("Ms. BETA MARY</td>", html)
+        Assert.Contains("Ms. BETA D&#39;SOUZA</td>", html)
         Assert.Contains("No Bills Found", Page($"Action=OP_BillingRefundList&mhcode=BH1&Fdate={Today}&Tdate={Yesterday}"))
     End Sub
 
@@ -118,6 +124,7 @@ Public Class BillTests
         Assert.DoesNotContain("ROB003", html)
         Assert.Contains(">75.50</td>", html)
         Assert.Contains("Mr. BRAVO ANIL", html)
+        Assert.Contains("Ms. BETA D&#39;SOUZA</td>", html)
         Assert.Single(Regex.Matches(html, ">Cancelled<"))
         Dim byNo = Page($"Action=OP_RefundSearch&rfdate={Today}&rfno=ROB002&ptno=")
         Assert.Contains("ROB002", byNo)

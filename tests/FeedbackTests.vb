@@ -89,6 +89,8 @@ Public Class FeedbackTests
         Assert.Equal("F002,F007", Keys(html, "data-fbslno='(\w+)'"))
         Assert.Equal("1,1,1,1,1,5", Summary(html))
         Assert.Contains("checked id='chkDiscActionPending'", html)
+        Assert.Contains("<img src='/Photos//PatientPhoto/d&#39;cruz.jpg'", html)
+        Assert.Contains("Master. Fgeorge D&#39;Cruz</td>", html)
     End Sub
 
     <Fact>

@@ -7,7 +7,7 @@ Public Class PlaceTests
         Assert.Contains("InsertTaluk('T01','Kochi','EKM','Ernakulam','KL','Kerala');", html)
         Assert.Contains("InsertTaluk('T02','Kothamangalam','EKM','Ernakulam','KL','Kerala');", html)
         Assert.DoesNotContain("Aluva", html)
-        Assert.Contains("<span style='color:red'>ko</span>chi", html)
+        Assert.Contains("<span style='color:red'>Ko</span>chi", html)
     End Sub
 
     <Fact>

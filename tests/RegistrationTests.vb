@@ -10,7 +10,7 @@ Public Class RegistrationTests
         Assert.Contains("InsertRegion('R1','Fairlands','636016','RT1','Omalur','RS1','Salem North','RTN','Tamil Nadu','txtRg');", html)
         Assert.Contains("InsertRegion('R2','Fairview'", html)
         Assert.DoesNotContain("Hasthampatti", html)
-        Assert.Contains("<span style='color:red'>fair</span>lands", html)
+        Assert.Contains("<span style='color:red'>Fair</span>lands", html)
     End Sub
 
     <Fact>
@@ -31,6 +31,7 @@ Public Class RegistrationTests
         Assert.Contains("InsertBloodGroup('A+','R1','POS','c');", html)
         Assert.Contains("InsertBloodGroup('AB-','R2','NEG','c');", html)
         Assert.DoesNotContain("O+", html)
+        Assert.Contains("<span style='color:red'>A+</span></a>", Page("Action=GetBloodGroup&sWord=a%2B&ctrl=c"))
         html = Page("Action=GetAgent&sWord=ravi")
         Assert.Contains("InsertAgent('Ravi Agencies','R1');", html)
         Assert.Contains("InsertAgent('Ravi Travels','R2');", html)
@@ -136,12 +137,13 @@ Public Class RegistrationTests
         Dim html = Page("Action=GetDepartment&mhCode=RH1&sWord=cardi")
         Assert.Contains("InsertDepartment('CARDIOLOGY','R1','C');", html)
         Assert.Contains("InsertDepartment('CARDIO REHAB','R3','R');", html)
-        Assert.Contains("<span style='color:red'>cardi</span>ology", html)
+        Assert.Contains("<span style='color:red'>Cardi</span>ology", html)
         Assert.DoesNotContain("NEUROLOGY", html)
         Assert.DoesNotContain("CARDIO LAB", html)
         html = Page("Action=GetDepartment&mhCode=RH1&sWord=cardi&ctrlId=txtDep")
         Assert.Contains("InsertDepartment('CARDIOLOGY','R1','C','txtDep');", html)
         Assert.Contains("InsertDepartment('CARDIAC SURGERY','R2','S','txtDep');", html)
+        Assert.Contains("Ear <span style='color:red'>(ENT</span>)</a>", Page("Action=GetDepartment&mhCode=RH1&sWord=(ent"))
     End Sub
 
     <Fact>
@@ -161,6 +163,7 @@ Public Class RegistrationTests
         Dim html = Page("Action=InsuranceList&sWord=starlit&mhcode=RH1")
         Assert.Contains("InsertInsurance('R1','Starlit Health','Y','N','AA9999','Northwind Corp','R1');", html)
         Assert.Contains("InsertInsurance('R2','Starlit Life','N','Y','','','');", html)
+        Assert.Contains("InsertInsurance('R5','Starlit O\u0027Brien','N','N','','','');", html)
         Assert.DoesNotContain("Unity", html)
         Assert.DoesNotContain("Starlit Mutual", html)
         Assert.Contains("InsertInsurance('R4','Starlit Mutual'", Page("Action=InsuranceList&sWord=starlit"))
@@ -171,10 +174,12 @@ Public Class RegistrationTests
         Dim html = Page("Action=SchemeList&sWord=gold")
         Assert.Contains("InsertScheme('R1','Gold Plan');", html)
         Assert.Contains("InsertScheme('R2','Gold Plus');", html)
+        Assert.Contains("InsertScheme('R4','Gold\u0027s Choice');", html)
         Assert.DoesNotContain("Silver", html)
         html = Page("Action=EMR_inOrganisationList&sWord=contoso")
         Assert.Contains("InsertinOrganisation('R1','Contoso Health');", html)
         Assert.Contains("InsertinOrganisation('R2','Contoso Care');", html)
+        Assert.Contains("InsertinOrganisation('R4','Contoso\u0027s Clinic');", html)
         Assert.DoesNotContain("Fabrikam", html)
     End Sub
 End Class
