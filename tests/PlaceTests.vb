@@ -1,4 +1,4 @@
-''' <summary>GetTaluk and GetPrTaluk (ajaxRequest.aspx.vb) through RegistrationBLL.GetTaluk.</summary>
+''' <summary>GetTaluk and GetPrTaluk (PFAjaxRequest.BillingLists.aspx.vb) through RegistrationBLL.GetTaluk.</summary>
 Public Class PlaceTests
     <Fact>
     Public Sub GetTaluk_lists_the_matching_taluks_with_district_and_state()

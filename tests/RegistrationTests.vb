@@ -1,6 +1,6 @@
 ''' <summary>
-''' The registration and master look-ups of PFAjaxRequest.4, PharmacyAjaxReader, ajaxRequest and
-''' opAjaxRequest, each through its BLL member (data: tests/data/registration.sql).
+''' The registration and master look-ups of PFAjaxRequest's Lookups, FeedBackActions, BillingLists and
+''' DepartmentsAndInsurance parts, each through its BLL member (data: tests/data/registration.sql).
 ''' </summary>
 Public Class RegistrationTests
     <Fact>
