@@ -43,21 +43,16 @@ Partial Class PFAjaxRequest
             Dim genFun As New GenFunction
             Dim ps As New CAS.SettingsBLL
             Dim pfb As New CAS.PatientFeedBackBLL
-            Dim hs As New Casdto.HospitalSettingsDto
-            Dim opb As New CAS.OutPatientBLL
-            Dim rsb As New CAS.ReferenceBLL
-            Dim ab As New CAS.AppointmentBLL
-            Dim dtn As DateTime, PtNo As Int32 = 0
+            Dim hs As Casdto.HospitalSettingsDto
+            Dim dtn As DateTime, Count As Int32 = 0
             Dim ReqDt As DateTime
             Dim sb As New StringBuilder
-            Dim webno As String = ""
-            Dim Gen As String
-            Dim dtIp As New DataTable
-            Dim dtIpCmpltd As New DataTable
-            Dim dtOp As New DataTable
-            Dim dtOpCmpltd As New DataTable
-            Dim invb As New CAS.InvestigationBLL
-            Dim docb As New CAS.DoctorBLL
+            Dim DataAttributes As String = ""
+            Dim Age As String
+            Dim dtPending As DataTable
+            Dim dtPendingNotDischarged As DataTable
+            Dim dtCompleted As DataTable
+            Dim dtCompletedNotDischarged As DataTable
             ' Blank or unparsable dates fall back instead of failing. FromDate becomes today and
             ' ToDate becomes FromDate, so with both blank the range is a single day.
             If FromDate = "" Then
@@ -78,8 +73,8 @@ Partial Class PFAjaxRequest
             ' the second table's query passes Status unchanged. The second call here adds
             ' "NoFilter" and a fixed condition string, and its rows are rendered only when
             ' chkPending is "Y" for in-patients.
-            dtIp = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "P" & Status, "", "", "")
-            dtIpCmpltd = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "P" & Status, "", "NoFilter", " A.DISC_DATE is null")
+            dtPending = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "P" & Status, "", "", "")
+            dtPendingNotDischarged = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "P" & Status, "", "NoFilter", " A.DISC_DATE is null")
             hs = ps.GetHospitalSettings
 
             sb.AppendLine("<div id='DivDashBoardOP' class='LGShadow' >")
@@ -140,13 +135,13 @@ Partial Class PFAjaxRequest
             sb.AppendLine("     </thead>")
 
             sb.AppendLine("     <tbody >")
-            PtNo = 0
-            Dim dtContainer As New DataTable
-            Dim FilType As Integer = 0
-            dtContainer = dtIp
-            ' Runs at most twice. The first pass renders dtIp. Only when chkPending is "Y" for
-            ' in-patients does FilType switch the source to dtIpCmpltd for one more pass, and
-            ' FilType = 1 is what ends the loop. PtNo is not reset between passes, so the second
+            Count = 0
+            Dim dtContainer As DataTable
+            Dim Pass As Integer = 0
+            dtContainer = dtPending
+            ' Runs at most twice. The first pass renders dtPending. Only when chkPending is "Y" for
+            ' in-patients does Pass switch the source to dtPendingNotDischarged for one more pass,
+            ' and Pass = 1 is what ends the loop. Count is not reset between passes, so the second
             ' source continues the numbering, e.g. rows 1-5 then 6-8.
             While (1)
 
@@ -154,9 +149,9 @@ Partial Class PFAjaxRequest
                 ' fb_PendStatus instead, so there the rights checks on the buttons decide what is
                 ' offered.
                 For Each dr As DataRow In dtContainer.Select("[rights]='true'")
-                    PtNo = PtNo + 1
+                    Count = Count + 1
                     sb.AppendLine("<tr>")
-                    sb.AppendLine("<td>" & PtNo & "</td>")
+                    sb.AppendLine("<td>" & Count & "</td>")
                     sb.AppendLine("<td>" & EncodeField(dr("fb_PtNo")) & "</td>")
                     sb.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='PInfoTd' valign='middle'>")
                     If IsDBNull(dr("PATIENTPHOTO")) Then
@@ -169,26 +164,26 @@ Partial Class PFAjaxRequest
                     sb.AppendLine(HttpUtility.HtmlEncode(dr("fb_AliasName").ToString.Replace(".", "")) + ". " & EncodeField(dr("fb_PtName")) & "")
                     If Type = "I" AndAlso Not IsDBNull(dr("fb_DiscDate")) Then sb.AppendLine("<span class='UserName span1' >D</span>")
                     sb.AppendLine("</td>")
-                    Gen = ""
+                    Age = ""
                     ' Zero or null parts are left out: YearAge 2, MonthAge 3 and DayAge 0 give "2Y
                     ' 3M ". If all three are missing, the cell holds only " / " and the gender.
                     If Not IsDBNull(dr("YearAge")) Then
                         If dr("YearAge") > 0 Then
-                            Gen = "<span style='color:orangered;'>" & dr("YearAge") & "</span>" & "Y "
+                            Age = "<span style='color:orangered;'>" & dr("YearAge") & "</span>" & "Y "
                         End If
                     End If
 
                     If Not IsDBNull(dr("MonthAge")) Then
                         If dr("MonthAge") > 0 Then
-                            Gen = Gen + "<span style='color:orangered;'>" & dr("MonthAge") & "</span>" & "M "
+                            Age = Age + "<span style='color:orangered;'>" & dr("MonthAge") & "</span>" & "M "
                         End If
                     End If
                     If Not IsDBNull(dr("DayAge")) Then
                         If dr("DayAge") > 0 Then
-                            Gen = Gen + "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
+                            Age = Age + "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
                         End If
                     End If
-                    sb.AppendLine("<td>" & Gen & " / " & GetGender(dr("Sex")) & "</td>")
+                    sb.AppendLine("<td>" & Age & " / " & GetGender(dr("Sex")) & "</td>")
                     sb.AppendLine("<td>" & EncodeField(dr("fb_Type")) & "</td>")
                     sb.AppendLine("<td style='width:5px'></td>")
                     If Type = "I" Then
@@ -198,7 +193,7 @@ Partial Class PFAjaxRequest
                     sb.AppendLine("<td style='width:5px'></td>")
                     sb.AppendLine("<td>" & EncodeField(dr("consultOrDischDate")) & "</td>")
                     sb.AppendLine("<td style='width:5px'></td>")
-                    webno = ""
+                    DataAttributes = ""
                     If Type = "I" Then
                         sb.AppendLine("<td>" & EncodeField(dr("fb_DiscDate")) & "</td>")
                     Else
@@ -224,15 +219,15 @@ Partial Class PFAjaxRequest
                     End If
                     ' The image this builds is hidden with display:none. It exists to carry the
                     ' row's keys as data- attributes in the markup.
-                    webno = "data-ipno='" & EncodeField(dr("fb_IpNo")) & "' "
-                    webno = webno & "data-ptno='" & EncodeField(dr("fb_PtNo")) & "' "
-                    webno = webno & "data-formno='" & EncodeField(dr("fb_formSlNo")) & "' "
-                    webno = webno & "data-fbslno='" & EncodeField(dr("fb_pfbSlNo")) & "' "
-                    webno = webno & "data-fbDate='" & EncodeField(dr("consultOrDischDate")) & "' "
-                    webno = webno & "data-editDate='" & EncodeField(dr("fb_editDate")) & "' "
+                    DataAttributes = "data-ipno='" & EncodeField(dr("fb_IpNo")) & "' "
+                    DataAttributes = DataAttributes & "data-ptno='" & EncodeField(dr("fb_PtNo")) & "' "
+                    DataAttributes = DataAttributes & "data-formno='" & EncodeField(dr("fb_formSlNo")) & "' "
+                    DataAttributes = DataAttributes & "data-fbslno='" & EncodeField(dr("fb_pfbSlNo")) & "' "
+                    DataAttributes = DataAttributes & "data-fbDate='" & EncodeField(dr("consultOrDischDate")) & "' "
+                    DataAttributes = DataAttributes & "data-editDate='" & EncodeField(dr("fb_editDate")) & "' "
 
 
-                    sb.AppendLine("<td><img src='../Img/Clear.png' style='display:none' class='PLink' " & webno & " title='Cancel Patient Feedback'></td>")
+                    sb.AppendLine("<td><img src='../Img/Clear.png' style='display:none' class='PLink' " & DataAttributes & " title='Cancel Patient Feedback'></td>")
                     ' Attach is offered only for rows that are neither closed nor cancelled and
                     ' where the user has rights. The empty cell keeps the columns aligned with the
                     ' header.
@@ -252,25 +247,25 @@ Partial Class PFAjaxRequest
                     Else
                         sb.AppendLine("<td><img src='../Img/Approved.png' id='Revert'  class='NewButton'  title='Revert Patient Feedback'><input type ='hidden' id='hdnPfbSlNo' value='" & EncodeField(dr("fb_pfbSlNo")) & "' /></td>")
                     End If
-                    webno = ""
+                    DataAttributes = ""
 
                     sb.AppendLine("</tr>")
                 Next
                 ' Uses chkPending, while the second table's loop uses chkCompleted, so each
                 ' checkbox controls only its own list.
-                If FilType = 0 And chkPending = "Y" And Type = "I" Then
+                If Pass = 0 And chkPending = "Y" And Type = "I" Then
 
-                    dtContainer = dtIpCmpltd
-                    FilType = 1
+                    dtContainer = dtPendingNotDischarged
+                    Pass = 1
                 Else
                     Exit While
                 End If
 
             End While
-            ' PtNo counts the rendered rows across both passes, so zero means neither source
+            ' Count holds the rendered rows of both passes, so zero means neither source
             ' produced a row. colspan 20 is wider than the widest header, which has 18 columns for
             ' in-patients.
-            If PtNo = 0 Then
+            If Count = 0 Then
                 sb.AppendLine("<tr>")
                 sb.AppendLine("<td colspan='20' style='text-align:center'>No Feedbacks !</td>")
                 sb.AppendLine("</tr>")
@@ -278,8 +273,8 @@ Partial Class PFAjaxRequest
             sb.AppendLine("        </tbody></table>")
             sb.AppendLine("    </div>")
 
-            dtOp = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, Status, "", "", "")
-            dtOpCmpltd = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, Status, "", "NoFilter", " A.DISC_DATE is null")
+            dtCompleted = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, Status, "", "", "")
+            dtCompletedNotDischarged = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, Status, "", "NoFilter", " A.DISC_DATE is null")
             If Type = "O" Then
                 sb.AppendLine("   <h1>Pending  <span class='SelList'>Out Patient</span> Feedbacks ")
                 sb.AppendLine("</h1>")
@@ -329,18 +324,18 @@ Partial Class PFAjaxRequest
 
             sb.AppendLine("     <tbody >")
 
-            ' Reset because PtNo still holds the first table's count.
-            PtNo = 0
-            dtContainer = dtOp
-            FilType = 0
+            ' Reset because Count still holds the first table's count.
+            Count = 0
+            dtContainer = dtCompleted
+            Pass = 0
             While (1)
                 For Each dr As DataRow In dtContainer.Rows
-                    ' Rows from dtOp and dtOpCmpltd are listed only when fb_PendStatus is 'N'.
-                    ' Other rows are skipped without taking a serial number.
+                    ' Rows from dtCompleted and dtCompletedNotDischarged are listed only when
+                    ' fb_PendStatus is 'N'. Other rows are skipped without taking a serial number.
                     If dr("fb_PendStatus") = "N" Then
-                        PtNo = PtNo + 1
+                        Count = Count + 1
                         sb.AppendLine("<tr>")
-                        sb.AppendLine("<td>" & PtNo & "</td>")
+                        sb.AppendLine("<td>" & Count & "</td>")
                         sb.AppendLine("<td>" & EncodeField(dr("fb_PtNo")) & "</td>")
                         sb.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='PInfoTd' valign='middle'>")
                         If IsDBNull(dr("PATIENTPHOTO")) Then
@@ -353,24 +348,24 @@ Partial Class PFAjaxRequest
                             sb.AppendLine("<span class='UserName span1' >D</span>")
                         End If
                         sb.AppendLine("</td>")
-                        Gen = ""
+                        Age = ""
                         If Not IsDBNull(dr("YearAge")) Then
                             If dr("YearAge") > 0 Then
-                                Gen = "<span style='color:orangered;'>" & dr("YearAge") & "</span>" & "Y "
+                                Age = "<span style='color:orangered;'>" & dr("YearAge") & "</span>" & "Y "
                             End If
                         End If
 
                         If Not IsDBNull(dr("MonthAge")) Then
                             If dr("MonthAge") > 0 Then
-                                Gen = Gen + "<span style='color:orangered;'>" & dr("MonthAge") & "</span>" & "M "
+                                Age = Age + "<span style='color:orangered;'>" & dr("MonthAge") & "</span>" & "M "
                             End If
                         End If
                         If Not IsDBNull(dr("DayAge")) Then
                             If dr("DayAge") > 0 Then
-                                Gen = Gen + "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
+                                Age = Age + "<span style='color:orangered;'>" & dr("DayAge") & "</span>" & "D"
                             End If
                         End If
-                        sb.AppendLine("<td>" & Gen & " / " & GetGender(dr("Sex")) & "</td>")
+                        sb.AppendLine("<td>" & Age & " / " & GetGender(dr("Sex")) & "</td>")
                         sb.AppendLine("<td>" & EncodeField(dr("fb_Type")) & "</td>")
                         sb.AppendLine("<td style='width:5px'></td>")
                         If Type = "I" Then
@@ -380,7 +375,7 @@ Partial Class PFAjaxRequest
                         sb.AppendLine("<td style='width:5px'></td>")
                         sb.AppendLine("<td>" & EncodeField(dr("consultOrDischDate")) & "</td>")
                         sb.AppendLine("<td style='width:5px'></td>")
-                        webno = ""
+                        DataAttributes = ""
                         If Type = "I" Then
                             sb.AppendLine("<td>" & EncodeField(dr("fb_DiscDate")) & "</td>")
                         Else
@@ -402,13 +397,13 @@ Partial Class PFAjaxRequest
                         ElseIf dr("fb_ActionStatus") = "Y" Then
                             sb.AppendLine("<td><div class='Arrived RowLegend'>Verified</div></td>")
                         End If
-                        webno = "data-ipno='" & EncodeField(dr("fb_IpNo")) & "' "
-                        webno = webno & "data-ptno='" & EncodeField(dr("fb_PtNo")) & "' "
-                        webno = webno & "data-formno='" & EncodeField(dr("fb_formSlNo")) & "' "
-                        webno = webno & "data-fbslno='" & EncodeField(dr("fb_pfbSlNo")) & "' "
-                        webno = webno & "data-fbDate='" & EncodeField(dr("consultOrDischDate")) & "' "
+                        DataAttributes = "data-ipno='" & EncodeField(dr("fb_IpNo")) & "' "
+                        DataAttributes = DataAttributes & "data-ptno='" & EncodeField(dr("fb_PtNo")) & "' "
+                        DataAttributes = DataAttributes & "data-formno='" & EncodeField(dr("fb_formSlNo")) & "' "
+                        DataAttributes = DataAttributes & "data-fbslno='" & EncodeField(dr("fb_pfbSlNo")) & "' "
+                        DataAttributes = DataAttributes & "data-fbDate='" & EncodeField(dr("consultOrDischDate")) & "' "
 
-                        sb.AppendLine("<td><img src='../Img/Clear.png' style='display:none' class='PLink' " & webno & " title='Cancel Patient Feedback'></td>")
+                        sb.AppendLine("<td><img src='../Img/Clear.png' style='display:none' class='PLink' " & DataAttributes & " title='Cancel Patient Feedback'></td>")
 
                         If (dr("fb_ClosedStatus") = "Y" Or dr("fb_CancStatus") = "Y" Or dr("rights") = "false") Then
                             sb.AppendLine("<td></td>")
@@ -423,21 +418,21 @@ Partial Class PFAjaxRequest
                         Else
                             sb.AppendLine("<td><img src='../Img/Approved.png' id='Revert'  class='NewButton'  title='Revert Patient Feedback'><input type ='hidden' id='hdnPfbSlNo' value='" & EncodeField(dr("fb_pfbSlNo")) & "' /></td>")
                         End If
-                        webno = ""
+                        DataAttributes = ""
 
                         sb.AppendLine("</tr>")
                     End If
                 Next
-                If FilType = 0 And chkCompleted = "Y" And Type = "I" Then
+                If Pass = 0 And chkCompleted = "Y" And Type = "I" Then
 
-                    dtContainer = dtOpCmpltd
-                    FilType = 1
+                    dtContainer = dtCompletedNotDischarged
+                    Pass = 1
                 Else
                     Exit While
                 End If
 
             End While
-            If PtNo = 0 Then
+            If Count = 0 Then
                 sb.AppendLine("<tr>")
                 sb.AppendLine("<td colspan='20' style='text-align:center'>No Feedbacks !</td>")
                 sb.AppendLine("</tr>")
@@ -448,115 +443,114 @@ Partial Class PFAjaxRequest
 
             'Summary
             Dim toCnt As Integer = 0
-            Dim IpIpNotcnt As Integer = 0
-            Dim webnos As String = ""
-            Dim dtIpTotal As New DataTable
-            Dim IpCnt As Integer = 0
-            ' The summary queries again instead of reusing the table data, and it overwrites dtIp,
-            ' dtOpCmpltd and dtIpCmpltd. Both tables are already in sb by this point, so these
-            ' reassignments must stay after them.
-            dtIpTotal = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "", "", "", "")
-            dtIp = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "PAll", "", "", "")
-            dtOpCmpltd = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "", "", "NoFilter", " A.DISC_DATE is null")
-            dtIpCmpltd = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "PAll", "", "NoFilter", " A.DISC_DATE is null")
+            Dim NonDischargedTotal As Integer = 0
+            Dim dtAll As DataTable
+            Dim NonDischargedCount As Integer = 0
+            ' The summary queries again instead of reusing the table data, and it overwrites
+            ' dtPending, dtCompletedNotDischarged and dtPendingNotDischarged. Both tables are
+            ' already in sb by this point, so these reassignments must stay after them.
+            dtAll = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "", "", "", "")
+            dtPending = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "PAll", "", "", "")
+            dtCompletedNotDischarged = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "", "", "NoFilter", " A.DISC_DATE is null")
+            dtPendingNotDischarged = pfb.GetFeedBackList(Session("UserCode"), dtn, ReqDt, Type, "PAll", "", "NoFilter", " A.DISC_DATE is null")
 
             sb.AppendLine("         <div id='DivRightSummary' class='LGShadow' >                  ")
             sb.AppendLine(" 	<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
             sb.AppendLine("      <!-- Summary Values and Notes -->                               ")
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            ' Both branches compute the same PtNo, and only the in-patient checkbox case adds
-            ' IpCnt from dtIpCmpltd.
+            ' Both branches compute the same Count, and only the in-patient checkbox case adds
+            ' NonDischargedCount from dtPendingNotDischarged.
             If (chkPending = "Y" And Type = "I") Then
-                IpCnt = dtIpCmpltd.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
-                PtNo = dtIp.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N' AND [rights]='true'").Count
+                NonDischargedCount = dtPendingNotDischarged.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
+                Count = dtPending.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N' AND [rights]='true'").Count
             Else
-                PtNo = dtIp.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
+                Count = dtPending.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
             End If
-            toCnt = toCnt + PtNo
-            ' Each box shows PtNo plus IpCnt. IpCnt is nonzero only when the matching checkbox is
-            ' "Y", and it is reset to 0 after every box so one box's extra never carries into the
-            ' next.
-            sb.AppendLine("     	<div  class='SummaryCount'>" & PtNo + IpCnt & "</div>")
+            toCnt = toCnt + Count
+            ' Each box shows Count plus NonDischargedCount. NonDischargedCount is nonzero only when
+            ' the matching checkbox is "Y", and it is reset to 0 after every box so one box's extra
+            ' never carries into the next.
+            sb.AppendLine("     	<div  class='SummaryCount'>" & Count + NonDischargedCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Pending Feedbacks</div>")
             sb.AppendLine("     </div>")
-            ' VB names are case-insensitive, so ipIpNotcnt is the IpIpNotcnt declared above. It
-            ' accumulates every IpCnt for the non-discharged box and the total.
-            ipIpNotcnt = ipIpNotcnt + IpCnt
-            IpCnt = 0
+            ' NonDischargedTotal accumulates every NonDischargedCount for the non-discharged box and
+            ' the total.
+            NonDischargedTotal = NonDischargedTotal + NonDischargedCount
+            NonDischargedCount = 0
             If (chkCompleted = "Y" And Type = "I") Then
-                IpCnt = dtOpCmpltd.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
-                PtNo = dtIpTotal.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                NonDischargedCount = dtCompletedNotDischarged.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                Count = dtAll.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
             Else
-                PtNo = dtIpTotal.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                Count = dtAll.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
             End If
-            toCnt = toCnt + PtNo
+            toCnt = toCnt + Count
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            sb.AppendLine("     	<div  class='SummaryCount'>" & PtNo + IpCnt & "</div>")
+            sb.AppendLine("     	<div  class='SummaryCount'>" & Count + NonDischargedCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Verified Feedbacks</div> ")
             sb.AppendLine("     </div>")
-            ipIpNotcnt = ipIpNotcnt + IpCnt
-            IpCnt = 0
+            NonDischargedTotal = NonDischargedTotal + NonDischargedCount
+            NonDischargedCount = 0
             If (chkCompleted = "Y" And Type = "I") Then
-                IpCnt = dtOpCmpltd.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
-                PtNo = dtIpTotal.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                NonDischargedCount = dtCompletedNotDischarged.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                Count = dtAll.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
             Else
-                PtNo = dtIpTotal.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                Count = dtAll.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
 
             End If
-            toCnt = toCnt + PtNo
+            toCnt = toCnt + Count
             sb.AppendLine("      <div class='SummaryMain'>                                       ")
-            sb.AppendLine("     	<div   class='SummaryCount'>" & PtNo + IpCnt & "</div> ")
+            sb.AppendLine("     	<div   class='SummaryCount'>" & Count + NonDischargedCount & "</div> ")
             sb.AppendLine("         <div class='SummaryNote'>Unverified Feedbacks</div>")
             sb.AppendLine("     </div>  ")
-            ipIpNotcnt = ipIpNotcnt + IpCnt
-            IpCnt = 0
+            NonDischargedTotal = NonDischargedTotal + NonDischargedCount
+            NonDischargedCount = 0
 
             If (chkCompleted = "Y" And chkPending = "Y" And Type = "I") Then
-                IpCnt = dtOpCmpltd.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + dtIpCmpltd.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
+                NonDischargedCount = dtCompletedNotDischarged.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + dtPendingNotDischarged.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
             ElseIf (chkPending = "Y" And Type = "I") Then
-                IpCnt = dtIpCmpltd.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
+                NonDischargedCount = dtPendingNotDischarged.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
             ElseIf (chkCompleted = "Y" And Type = "I") Then
-                IpCnt = dtOpCmpltd.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count
+                NonDischargedCount = dtCompletedNotDischarged.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count
             End If
-            ' Cancelled rows are counted from both lists: those in dtIpTotal with fb_PendStatus
-            ' 'N', plus those in dtIp where rights is 'true'. The closed count below follows the
+            ' Cancelled rows are counted from both lists: those in dtAll with fb_PendStatus 'N',
+            ' plus those in dtPending where rights is 'true'. The closed count below follows the
             ' same pattern.
-            PtNo = dtIpTotal.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + dtIp.Select("[fb_CancStatus]='Y' AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
-            toCnt = toCnt + PtNo
+            Count = dtAll.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + dtPending.Select("[fb_CancStatus]='Y' AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count
+            toCnt = toCnt + Count
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            sb.AppendLine("     	<div  class='SummaryCount'>" & PtNo + IpCnt & "</div>")
+            sb.AppendLine("     	<div  class='SummaryCount'>" & Count + NonDischargedCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Cancelled Feedbacks </div> ")
             sb.AppendLine("     </div> ")
-            ipIpNotcnt = ipIpNotcnt + IpCnt
-            IpCnt = 0
+            NonDischargedTotal = NonDischargedTotal + NonDischargedCount
+            NonDischargedCount = 0
             If (chkCompleted = "Y" And chkPending = "Y" And Type = "I") Then
-                IpCnt = dtOpCmpltd.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count + dtIpCmpltd.Select("[fb_ClosedStatus]='Y'  AND [rights]='true'").Count
+                NonDischargedCount = dtCompletedNotDischarged.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count + dtPendingNotDischarged.Select("[fb_ClosedStatus]='Y'  AND [rights]='true'").Count
             ElseIf (chkPending = "Y" And Type = "I") Then
-                IpCnt = dtIpCmpltd.Select("[fb_ClosedStatus]='Y'  AND [rights]='true'").Count
+                NonDischargedCount = dtPendingNotDischarged.Select("[fb_ClosedStatus]='Y'  AND [rights]='true'").Count
             ElseIf (chkCompleted = "Y" And Type = "I") Then
-                IpCnt = dtOpCmpltd.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count
+                NonDischargedCount = dtCompletedNotDischarged.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count
             End If
 
-            PtNo = dtIpTotal.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count + dtIp.Select("[fb_ClosedStatus]='Y'  AND [rights]='true'").Count
-            toCnt = toCnt + PtNo
+            Count = dtAll.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count + dtPending.Select("[fb_ClosedStatus]='Y'  AND [rights]='true'").Count
+            toCnt = toCnt + Count
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            sb.AppendLine("     	<div  class='SummaryCount'>" & PtNo + IpCnt & "</div>")
+            sb.AppendLine("     	<div  class='SummaryCount'>" & Count + NonDischargedCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Closed Feedbacks</div>  ")
             sb.AppendLine("     </div> ")
-            ipIpNotcnt = ipIpNotcnt + IpCnt
+            NonDischargedTotal = NonDischargedTotal + NonDischargedCount
             If Type = "I" Then
                 sb.AppendLine("     <div class='SummaryMain'>                                        ")
-                sb.AppendLine("     	<div  class='SummaryCount' style='background-color:#267397'>" & ipIpNotcnt & "</div>")
+                sb.AppendLine("     	<div  class='SummaryCount' style='background-color:#267397'>" & NonDischargedTotal & "</div>")
                 sb.AppendLine("         <div class='SummaryNote'>Non-discharged Feedbacks</div>  ")
                 sb.AppendLine("     </div> ")
             End If
-            PtNo = toCnt
+            Count = toCnt
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
             ' The total is the sum of every box above it. toCnt holds the main counts and
-            ' ipIpNotcnt the non-discharged extras. For example, pending 4+1, verified 3+0,
-            ' unverified 2+2, cancelled 1+0 and closed 0+1 give toCnt 10, ipIpNotcnt 4 and a total
-            ' of 14.
-            sb.AppendLine("     	<div class='SummaryCount'>" & PtNo + ipIpNotcnt & "</div>")
+            ' NonDischargedTotal the non-discharged extras. For example, pending 4+1, verified 3+0,
+            ' unverified 2+2, cancelled 1+0 and closed 0+1 give toCnt 10, NonDischargedTotal 4
+            ' and a total of 14.
+            sb.AppendLine("     	<div class='SummaryCount'>" & Count + NonDischargedTotal & "</div>")
             sb.AppendLine("         <div class='SummaryNote'><b class='DocName'>Total Feedbacks</b></div> ")
             sb.AppendLine("     </div>")
             sb.AppendLine(" </div> ")

@@ -20,15 +20,14 @@ Partial Public Class PFAjaxRequest
         Dim sb As New StringBuilder
 
         Dim BillBll As New OPBillBLL
-        Dim AppBll As New AppointmentBLL
         Dim dt As New DataTable
         Dim AppTable As New DataTable
         Dim DrArray() As DataRow
         Dim ar_date As DateTime
 
         Dim DtVisit As DateTime
-        Dim Var As String
-        Dim Var1 As String
+        Dim VisitSortOrder As String
+        Dim BookingSortOrder As String
         Dim i As Integer
         Dim Dr As DataRow
         Dim DRVis As DataRow
@@ -39,20 +38,13 @@ Partial Public Class PFAjaxRequest
         Dim Status As String = ""
         Dim intcounter As Integer = 0
         Dim HosSettBLL As New SettingsBLL
-        Dim HosSettings As New HospitalSettingsDto
-        Dim RefBll As New ReferenceBLL
-        Dim InvBll As New InvestigationBLL
-        Dim DocBll As New DoctorBLL
+        Dim HosSettings As HospitalSettingsDto
         Dim OPConsultBll As New OpConsultBLL
         Dim CRTable As New DataTable
         Dim PatDocTable As New DataTable
         Try
             Dim objMenuBll As New MenuBLL
             Dim userrights As DataTable = objMenuBll.GetUserMenuData(Session("HoCode"), Session("UserCode"), Session("UserName"), "OP", "S", "")
-            ' The rights table is kept in ViewState because the App branch reads it back from
-            ' there for the Mark Arrival, Cancel Visit and Manage Appointments checks. This must
-            ' run before the Select Case, or those casts get Nothing.
-            Me.ViewState("Rights") = userrights
             ' An empty or unparseable FromDate falls back to today's date. A bad value is never
             ' reported back to the caller.
             If FromDate = "" Then
@@ -92,10 +84,10 @@ Partial Public Class PFAjaxRequest
                 ' after it as a sibling fragment in the same response.
                 Case "Op"
 
-                    Dim OpDVar As String
+                    Dim ClinicWiseNewOld As String
                     ' When this returns "N", the Type column is taken from VSC_FIRST. Any other
                     ' value switches it to VSC_ENT, in both the waiting and consulted lists.
-                    OpDVar = BillBll.GetClinicWiseNewOld(Session("HoCode"))
+                    ClinicWiseNewOld = BillBll.GetClinicWiseNewOld(Session("HoCode"))
 
                     sb.AppendLine("<div id='DivDashBoardOP' class='LGShadow' >")
 
@@ -134,21 +126,20 @@ Partial Public Class PFAjaxRequest
                     sb.AppendLine("     </thead>")
                     sb.AppendLine("     <tbody>")
                     intcounter = 0
-                    Var = ""
 
                     ' Token mode orders the rows by token number, otherwise by visit serial
-                    ' number. Var is also reused as the sort order for the consulted list, so it
-                    ' must stay set until then.
+                    ' number. VisitSortOrder also sorts the consulted list, so it must stay set
+                    ' until then.
                     If HosSettings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
-                        Var = "vsn_token ASC"
+                        VisitSortOrder = "vsn_token ASC"
                     Else
-                        Var = "VSN_SERIALNO ASC"
+                        VisitSortOrder = "VSN_SERIALNO ASC"
                     End If
 
                     ' The waiting list takes the active statuses A, P, B, S, Q and R. It also
                     ' takes visits already at 'O' whose reopen status is 'R', so a completed visit
                     ' that was reopened shows here with the "(R)" marker.
-                    DrArray = AppTable.Select("VSC_STATUS in ('A','P','B','S','Q','R') or (VSC_STATUS='O' and vsc_reopenstatus='R')", Var)
+                    DrArray = AppTable.Select("VSC_STATUS in ('A','P','B','S','Q','R') or (VSC_STATUS='O' and vsc_reopenstatus='R')", VisitSortOrder)
                     For Each Dr In DrArray
                         intcounter += 1
                         sb.AppendLine("<tr style='cursor:default' data-VsStatus='" & HtmlText(Dr("VSC_STATUS")) & "'>")
@@ -191,7 +182,7 @@ Partial Public Class PFAjaxRequest
                         ' leaves the cell ending in " / ".
                         sb.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 80px;white-space:  nowrap;'>" & PtnAge & " / " & HtmlText(IIf(IsDBNull(Dr("PTC_SEX")), "", Dr("PTC_SEX"))) & "</td>")
 
-                        If OpDVar = "N" Then
+                        If ClinicWiseNewOld = "N" Then
                             If Not IsDBNull(Dr("VSC_FIRST")) Then
                                 ' VSC_FIRST values "N" and "F" both read as New, and every other
                                 ' non-null value reads as Old.
@@ -264,20 +255,19 @@ Partial Public Class PFAjaxRequest
                             End If
                         End If
                         '--------- INFECTION ---START
-                        Dim InfectStatusFlag As String = ""
                         If Not IsDBNull(Dr("InfectStatus")) Then
-                            Dim strNewPtNo As String = ""
+                            Dim EncodedPtNo As String = ""
                             If Not IsDBNull(Dr("pt_no")) Then
-                                strNewPtNo = HtmlText(Dr("pt_no"))
+                                EncodedPtNo = HtmlText(Dr("pt_no"))
                             End If
                             ' "VL" and "CN" both show the disease icon, and "CN" also carries the
                             ' Contagious class. Any other non-null value adds nothing. The patient
                             ' number in data-infdisptno is already HTML-encoded.
                             If Dr("InfectStatus") = "VL" Then
-                                Status = Status & "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & strNewPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px' >"
+                                Status = Status & "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & EncodedPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px' >"
                             End If
                             If Dr("InfectStatus") = "CN" Then
-                                Status = Status & "<img id='imgalert ' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & strNewPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px'>"
+                                Status = Status & "<img id='imgalert ' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & EncodedPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px'>"
                             End If
                         End If
                         '--------- INFECTION ---END
@@ -368,7 +358,7 @@ Partial Public Class PFAjaxRequest
                     ' 'R', which the waiting list already shows. In a DataTable expression a
                     ' comparison with a null value is never true, so rows whose reopen status is
                     ' null are not selected either.
-                    DrArray = AppTable.Select("VSC_STATUS in ('V','C','O') and vsc_reopenstatus<>'R'", Var)
+                    DrArray = AppTable.Select("VSC_STATUS in ('V','C','O') and vsc_reopenstatus<>'R'", VisitSortOrder)
                     For Each DRVis In DrArray
                         intcounter += 1
                         sb.AppendLine("<tr data-VsStatus='" & HtmlText(DRVis("VSC_STATUS")) & "'>")
@@ -401,7 +391,7 @@ Partial Public Class PFAjaxRequest
                         End If
                         sb.AppendLine("<td style='overflow:  hidden; text-overflow: ellipsis;max-width: 80px;white-space:  nowrap;'>" & PtnAge & " / " & HtmlText(IIf(IsDBNull(DRVis("PTC_SEX")), "", DRVis("PTC_SEX"))) & "</td>")
 
-                        If OpDVar = "N" Then
+                        If ClinicWiseNewOld = "N" Then
                             If Not IsDBNull(DRVis("VSC_FIRST")) Then
                                 sb.AppendLine("<td>" & IIf(DRVis("VSC_FIRST") = "N", "New", IIf(DRVis("VSC_FIRST") = "F", "New", "Old")) & "</td>")
                             Else
@@ -469,17 +459,16 @@ Partial Public Class PFAjaxRequest
                             End If
                         End If
                         '--------- INFECTION ---START
-                        Dim InfectStatusFlag As String = ""
                         If Not IsDBNull(DRVis("InfectStatus")) Then
-                            Dim strNewPtNo As String = ""
+                            Dim EncodedPtNo As String = ""
                             If Not IsDBNull(DRVis("pt_no")) Then
-                                strNewPtNo = HtmlText(DRVis("pt_no"))
+                                EncodedPtNo = HtmlText(DRVis("pt_no"))
                             End If
                             If DRVis("InfectStatus") = "VL" Then
-                                Status = Status & "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & strNewPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px' >"
+                                Status = Status & "<img id='imgalert' class='Vulnerable InfectionFlag' data-infdisptno='" & EncodedPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px' >"
                             End If
                             If DRVis("InfectStatus") = "CN" Then
-                                Status = Status & "<img id='imgalert ' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & strNewPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px'>"
+                                Status = Status & "<img id='imgalert ' class='Vulnerable Contagious InfectionFlag' data-infdisptno='" & EncodedPtNo & "' src='../img/Diseases.png' alt='alert img' width='16px'>"
                             End If
                         End If
                         '--------- INFECTION ---END
@@ -496,10 +485,7 @@ Partial Public Class PFAjaxRequest
                         Select Case DRVis("VSC_STATUS")
 
                             Case "C", "V"
-                                If DRVis("VSC_STATUS") = "C" Or DRVis("VSC_STATUS") = "V" Then
-                                    sb.AppendLine("<td><div class='Consulted RowLegend'>Consulted</div>" & ReopenStatus & "</td>")
-
-                                End If
+                                sb.AppendLine("<td><div class='Consulted RowLegend'>Consulted</div>" & ReopenStatus & "</td>")
                             Case "O"
                                 sb.AppendLine("<td><div class='Completed RowLegend'>Completed</div>" & ReopenStatus & "</td>")
                             Case Else
@@ -569,19 +555,19 @@ Partial Public Class PFAjaxRequest
                     sb.AppendLine("      </tr>                ")
                     sb.AppendLine("     </thead>              ")
                     sb.AppendLine("     <tbody>")
-                    Dim Letter As String = ""
-                    Dim Letter1 As String = ""
-                    Var1 = ""
+                    Dim CellHtml As String = ""
+                    Dim NotesSlNo As String = ""
+                    BookingSortOrder = ""
                     ' Slot mode sorts bookings by slot start time and token mode by token number.
                     ' This choice matches the second column shown for each row.
                     If HosSettings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
-                        Var1 = "ApBk_AppFrom"
+                        BookingSortOrder = "ApBk_AppFrom"
                     Else
-                        Var1 = "ApBk_AppToken"
+                        BookingSortOrder = "ApBk_AppToken"
                     End If
                     ' Cancelled bookings never appear in the list, but they are still counted in
                     ' the "Cancelled" and "Total Appointments" summary figures.
-                    DrArray = dt.Select("ApBk_AppCancel='N'", Var1)
+                    DrArray = dt.Select("ApBk_AppCancel='N'", BookingSortOrder)
                     For Each DRApp In DrArray
 
                         intcounter += 1
@@ -614,8 +600,8 @@ Partial Public Class PFAjaxRequest
                         End If
                         sb.AppendLine("<span class='spnPatientName'>" & HtmlText(DRApp("ApBk_PtName")) & "</span></td>")
 
-                        Letter = ""
-                        Letter1 = ""
+                        CellHtml = ""
+                        NotesSlNo = ""
                         PtnAge = ""
 
                         If Not IsDBNull(DRApp("YEARAGE")) Then
@@ -646,25 +632,25 @@ Partial Public Class PFAjaxRequest
                         sb.AppendLine("<td>" & HtmlText(DRApp("Nationality")) & "</td>")
                         sb.AppendLine("<td style='text-overflow: ellipsis;max-width: 150px;'  title='" & HtmlText(DRApp("DOC_NAME")) & "'>" & HtmlText(DRApp("DOC_NAME")) & "</td>")
                         If DRApp("APBK_APPCONFIRM") = "Y" Then
-                            Letter = "<img src='../Img/ConfirmGreen.png' title='Confirmed'>"
+                            CellHtml = "<img src='../Img/ConfirmGreen.png' title='Confirmed'>"
                         End If
-                        Letter1 = ""
+                        NotesSlNo = ""
                         ' Only the existence of remarks is shown here, never the remark text. The
                         ' booking serial goes into data-infdisslno, and it stays empty when there
                         ' are no remarks.
                         If Not IsDBNull(DRApp("ApBk_AppRemarks")) Then
-                            Letter1 = HtmlText(DRApp("APBK_SLNO"))
-                            Letter = Letter & "<img id='imgNotes' src='../img/view.png' width='14px'>"
+                            NotesSlNo = HtmlText(DRApp("APBK_SLNO"))
+                            CellHtml = CellHtml & "<img id='imgNotes' src='../img/view.png' width='14px'>"
                         End If
-                        sb.AppendLine("<td><div class='AppointNotes' data-infdisslno='" & Letter1 & "'>" & Letter & "</div></td>")
-                        ' Letter is reused. Its Info-cell content was already written above, so
+                        sb.AppendLine("<td><div class='AppointNotes' data-infdisslno='" & NotesSlNo & "'>" & CellHtml & "</div></td>")
+                        ' CellHtml is reused. Its Info-cell content was already written above, so
                         ' overwriting it here does not change that cell.
                         If DRApp("APBK_APPARRIVALMARK") = "Y" Then
-                            Letter = "<div style='min-width: 54px!important' class='Arrived RowLegend'>Arrived</div>"
+                            CellHtml = "<div style='min-width: 54px!important' class='Arrived RowLegend'>Arrived</div>"
                         Else
-                            Letter = "<div class='Reserved RowLegend'>Reserved</div>"
+                            CellHtml = "<div class='Reserved RowLegend'>Reserved</div>"
                         End If
-                        sb.AppendLine("<td>" & Letter & "</td>")
+                        sb.AppendLine("<td>" & CellHtml & "</td>")
                         sb.AppendLine("<td>" & HtmlText(DRApp("ApBk_PtMobile")) & "</td>")
                         If Not IsDBNull(DRApp("ptc_lophone")) Then
                             sb.AppendLine("<td>" & HtmlText(DRApp("ptc_lophone")) & "</td>")
@@ -678,36 +664,36 @@ Partial Public Class PFAjaxRequest
                             ' Both dates are formatted the same way, so equal strings mean the
                             ' same calendar day. The comparison uses the server's own date.
                             If DRApp("APBK_APPARRIVALMARK") <> "Y" And GenFun.GetDateString(DRApp("APBK_APPDATE"), "dd/MM/yyyy") = GenFun.GetDateString(Date.Today, "dd/MM/yyyy") Then
-                                Letter = "data-apbkslno='" & HtmlText(DRApp("APBK_SLNO")) & "' "
+                                CellHtml = "data-apbkslno='" & HtmlText(DRApp("APBK_SLNO")) & "' "
                                 ' A blank or null patient number sends data-type 'R' with an empty
                                 ' data-ptno. An existing patient sends 'V' with their number.
                                 If IsDBNull(DRApp("ApBk_PtNo")) Or DRApp("ApBk_PtNo").ToString.Trim = "" Then
-                                    Letter = Letter & "data-ptno='' "
-                                    Letter = Letter & "data-type='R' "
+                                    CellHtml = CellHtml & "data-ptno='' "
+                                    CellHtml = CellHtml & "data-type='R' "
                                 Else
-                                    Letter = Letter & "data-ptno='" & HtmlText(DRApp("ApBk_PtNo")) & "' "
-                                    Letter = Letter & "data-type='V' "
+                                    CellHtml = CellHtml & "data-ptno='" & HtmlText(DRApp("ApBk_PtNo")) & "' "
+                                    CellHtml = CellHtml & "data-type='V' "
                                 End If
-                                Letter = Letter & "data-docode='" & HtmlText(DRApp("APBK_DOCTORCODE")) & "' "
+                                CellHtml = CellHtml & "data-docode='" & HtmlText(DRApp("APBK_DOCTORCODE")) & "' "
 
-                                Letter = Letter & "data-appdate='" & GenFun.GetDateString(DRApp("APBK_APPDATE"), "dd/MM/yyyy") & "' "
-                                Letter = Letter & "data-apptoken='" & HtmlText(DRApp("APBK_APPTOKEN")) & "' "
+                                CellHtml = CellHtml & "data-appdate='" & GenFun.GetDateString(DRApp("APBK_APPDATE"), "dd/MM/yyyy") & "' "
+                                CellHtml = CellHtml & "data-apptoken='" & HtmlText(DRApp("APBK_APPTOKEN")) & "' "
                                 ' data-apptime is filled only in Slot mode, and it is the raw
                                 ' field text rather than the GetLocalTime output shown in the Slot
                                 ' Time column.
                                 If HosSettings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Slot Then
-                                    Letter = Letter & "data-apptime='" & HtmlText(DRApp("APBK_APPFROM")) & "' "
+                                    CellHtml = CellHtml & "data-apptime='" & HtmlText(DRApp("APBK_APPFROM")) & "' "
                                 Else
-                                    Letter = Letter & "data-apptime='' "
+                                    CellHtml = CellHtml & "data-apptime='' "
                                 End If
 
-                                Letter = Letter & "data-mhcode='" & HtmlText(DRApp("APBK_APPHOSPITALCODE")) & "' "
+                                CellHtml = CellHtml & "data-mhcode='" & HtmlText(DRApp("APBK_APPHOSPITALCODE")) & "' "
 
                                 ' The Mark Arrival button is rendered only for users whose menu
                                 ' rights include ALLOW_MARK_ARRIVAL. Others get an empty cell, so
                                 ' the column count stays the same.
-                                If CType(ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_MARK_ARRIVAL'").Count > 0 Then
-                                    sb.AppendLine("<td><img src='../img/Arrived.png' id='btnArrived'  value='Save Visit' " & Letter & " class='NewButton' style='display:inline;margin-top: 1px; padding: 2px;' title='Mark Arrival' /></td>")
+                                If userrights.Select("CMENU_UNIQUEID='ALLOW_MARK_ARRIVAL'").Count > 0 Then
+                                    sb.AppendLine("<td><img src='../img/Arrived.png' id='btnArrived'  value='Save Visit' " & CellHtml & " class='NewButton' style='display:inline;margin-top: 1px; padding: 2px;' title='Mark Arrival' /></td>")
                                 Else
                                     sb.AppendLine("<td>&nbsp;&nbsp;</td>")
                                 End If
@@ -718,9 +704,9 @@ Partial Public Class PFAjaxRequest
                                 If IsDBNull(DRApp("ApBk_PtNo")) Or DRApp("ApBk_PtNo").ToString.Trim = "" Then
                                     sb.AppendLine("<td></td>")
                                 Else
-                                    Letter = "data-apbkslno='" & HtmlText(DRApp("APBK_SLNO")) & "' "
-                                    If CType(ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And CDate(DRApp("APBK_APPDATE")).Date <= Date.Today Then
-                                        sb.AppendLine("<td><img src='../img/visitcancel.png'  alt='' id='btnCancel'  value='Cancel Visit' " & Letter & " class='NewButton' style='display:inline;margin-top: 1px;' title='Visit Cancel' /></td>")
+                                    CellHtml = "data-apbkslno='" & HtmlText(DRApp("APBK_SLNO")) & "' "
+                                    If userrights.Select("CMENU_UNIQUEID='ALLOW_CANCEL_VISIT'").Count > 0 And CDate(DRApp("APBK_APPDATE")).Date <= Date.Today Then
+                                        sb.AppendLine("<td><img src='../img/visitcancel.png'  alt='' id='btnCancel'  value='Cancel Visit' " & CellHtml & " class='NewButton' style='display:inline;margin-top: 1px;' title='Visit Cancel' /></td>")
                                     Else
                                         sb.AppendLine("<td>&nbsp;&nbsp;</td>")
                                     End If
@@ -744,7 +730,7 @@ Partial Public Class PFAjaxRequest
                     sb.AppendLine("    </div>")
                     ' The Manage Appointments button is left out entirely unless the user holds
                     ' ALLOW_MANAGE_APPOINTMENT.
-                    If CType(ViewState("Rights"), DataTable).Select("CMENU_UNIQUEID='ALLOW_MANAGE_APPOINTMENT'").Count > 0 Then
+                    If userrights.Select("CMENU_UNIQUEID='ALLOW_MANAGE_APPOINTMENT'").Count > 0 Then
                         sb.AppendLine("    <input type='button' id='btnNewApp' value='Manage Appointments' class='NewButton' style='margin-right:15%'/>")
                     End If
 
@@ -756,8 +742,7 @@ Partial Public Class PFAjaxRequest
                     sb.AppendLine("<div id='DivDashBoardOP' class='LGShadow' >")
                     sb.AppendLine("   <h1>Consulting Rooms </h1>")
                     sb.AppendLine("   	<div id='DivOutPatListPending'  >")
-                    Dim crtableno As Integer = 0
-                    For i = crtableno To CRTable.Rows.Count - 1
+                    For i = 0 To CRTable.Rows.Count - 1
                         ' Only "N" counts as free. Any other value is drawn as an engaged room and
                         ' goes through the patient and doctor lookups.
                         If CRTable.Rows(i)("CRC_ENGAGED") = "N" Then
@@ -774,11 +759,8 @@ Partial Public Class PFAjaxRequest
                             ' any of them returns no rows, the exception is caught below and
                             ' nothing is written for the whole request.
                             PatDocTable = OPConsultBll.GetPatDocDetails(CRTable.Rows(i)("CRC_CODE"))
-                            Dim PatTable As New DataTable
-                            Dim DrTable As New DataTable
-                            PatTable = OPConsultBll.Pat_details(PatDocTable.Rows(0)("PT_NO").ToString)
-
-                            DrTable = OPConsultBll.doc_details(PatDocTable.Rows(0)("DO_CODE").ToString)
+                            Dim PatTable As DataTable = OPConsultBll.Pat_details(PatDocTable.Rows(0)("PT_NO").ToString)
+                            Dim DrTable As DataTable = OPConsultBll.doc_details(PatDocTable.Rows(0)("DO_CODE").ToString)
                             sb.AppendLine("<span class='SpDr'>Dr. " + HtmlText(DrTable.Rows(0)("DOC_NAME").ToString) + "</span><br/>")
                             ' The name is shown as SAC_DESC, a dot, then PTC_PTNAME, with no
                             ' space, and the same text fills the tooltip.
@@ -797,7 +779,6 @@ Partial Public Class PFAjaxRequest
 
 
             intcounter = 0
-            Var = ""
 
             ' A summary panel is added only for these three screens. "Dashboard" or an unknown
             ' Screen gets neither a list nor a summary.
