@@ -20,14 +20,11 @@ Partial Class PFAjaxRequest
     Private Sub OP_Search(ByVal FromDate As String, ByVal ToDate As String, ByVal billno As String, ByVal ptNo As String, ByVal ptName As String _
                                    , ByVal type As String, ByVal net As String, ByVal customer As String, ByVal billserial As String, Optional ByVal mode As String = "", Optional ByVal mhCode As String = "")
         Dim gen As New GenFunction
-        Dim dt As New DataTable
         Dim FDate As Date
         Dim TDate As Date
         Dim strHTML As New StringBuilder
-        Dim strBillNo As String = ""
         Dim i As Integer = 0
         Dim strWhere As String = ""
-        Dim today As Date = Date.Today
         Dim bll As New SettingsBLL
         Dim HospitalSettings As New HospitalSettingsDto
         Dim objOPBillBLL As New OPBillBLL
@@ -331,7 +328,6 @@ Partial Class PFAjaxRequest
                 strHTML.AppendLine("    </div>")
 
                 strWhere = ""
-                Dim CashCount As Integer = 0
                 Dim count As Integer
                 strHTML.AppendLine("         <div id='DivRightSummary' class='LGShadow'  style='height: 464px;'>                  ")
                 strHTML.AppendLine(" 	<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
@@ -349,7 +345,6 @@ Partial Class PFAjaxRequest
                 strHTML.AppendLine("         <div class='SummaryNote'>Credit Bills</div>              ")
                 strHTML.AppendLine("     </div>")
                 count = ds.Select("[OPC_CACR]='C'").Count
-                CashCount = CashCount + count
                 strHTML.AppendLine("     <div class='SummaryMain'>                                        ")
                 strHTML.AppendLine("     	<div class='SummaryCount'>" & count & "</div>")
                 strHTML.AppendLine("         <div class='SummaryNote'>Cash Bills</div>           ")

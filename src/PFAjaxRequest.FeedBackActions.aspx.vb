@@ -24,11 +24,8 @@ Partial Class PFAjaxRequest
     Private Sub FB_GetActionPendingList(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional Group As String = "", Optional ByVal chkActionPending As String = "")
         Dim genFun As New GenFunction
         Dim ucIp As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
-        Dim PIpBLL As OutPatientBLL
         Dim discPenBll As PatientFeedBackBLL = New PatientFeedBackBLL
         Dim sb = New System.Text.StringBuilder
-        PIpBLL = New OutPatientBLL
-        Dim apmBLL As New AppointmentBLL
         Dim Dtdischg As DataTable = New DataTable
         Dim dtActionPend As DataTable = New DataTable
         Dim set_bll As SettingsBLL
@@ -37,22 +34,10 @@ Partial Class PFAjaxRequest
         Dim sbtn As String = ""
         iCount = 0
 
-        Dim patbll As PatientBLL = New PatientBLL
         set_bll = New SettingsBLL
         ucIp = New HospitalSettingsDto
-        Dim ref_BLL As ReferenceBLL
-        Dim inv_bll As InvestigationBLL
-        Dim doc_Bll As DoctorBLL
-
-        ref_BLL = New ReferenceBLL
-        inv_bll = New InvestigationBLL
-        doc_Bll = New DoctorBLL
 
         Try
-            Dim dtTemp As DataTable
-            Dim count, TotCount As Integer
-            Dim RegDate As String
-            dtTemp = New DataTable
 
             If FromDate = "" Then
                 sdate = Date.Today
@@ -211,7 +196,6 @@ GetNext:
 
             'end of list dashboard 
             Dim Totval As Integer = 0
-            Dim sTag As String = ""
             Dim dtAction As New DataTable
             dtAction = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "", "", "", "")
             Dtdischg = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "PAll", "", "", "")

@@ -149,22 +149,12 @@ Partial Class PFAjaxRequest
 
     Private Sub SearchEmployee(ByVal empCode As String, ByVal empName As String, ByVal type As String)
 
-        Dim genFn As New GenFunction
-        Dim dtlist As New DataTable
-        Dim _hospitalDto As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
-        Dim _patientBAL As Cylaza.Mediware.CAS.Domain.PatientBLL
-        Dim _ObjBLLSettings As SettingsBLL
         Dim strWhere As String
         Dim Rcount As Integer
-        Dim ToDate As DateTime = DateTime.Today
         Dim sbTable As New System.Text.StringBuilder
-        Dim strActoration As String = ""
         Rcount = 0
         strWhere = ""
-        _ObjBLLSettings = New SettingsBLL
-        _hospitalDto = New HospitalSettingsDto
         Dim _objBLLService As New OPBillBLL
-        _patientBAL = New PatientBLL
         Try
 
             Dim dtTable As New DataTable

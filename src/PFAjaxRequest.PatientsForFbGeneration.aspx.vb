@@ -22,16 +22,9 @@ Partial Class PFAjaxRequest
         Dim objHospitalSetDto As HospitalSettingsDto
 
         Dim objPatientFeedBack As New PatientFeedBackBLL
-        Dim objOutPatientBLL As New OutPatientBLL
-        Dim objAppointmentBLL As New AppointmentBLL
-        Dim objInPatientBLL As New InPatientBLL
 
-        Dim dtOutpatientListDisRequested As New DataTable
         Dim dtOutpatientListWaiting As New DataTable
         Dim dtInpatientList As New DataTable
-        Dim ObjReferenceBLL As ReferenceBLL
-        Dim objInvestigation As InvestigationBLL
-        Dim objDoctorBLL As DoctorBLL
         Dim strHTML As New System.Text.StringBuilder
         Dim objSettingsBLL As SettingsBLL
         Dim ToDate As DateTime
@@ -42,9 +35,6 @@ Partial Class PFAjaxRequest
         Count = 0
         objSettingsBLL = New SettingsBLL
         objHospitalSetDto = New HospitalSettingsDto
-        ObjReferenceBLL = New ReferenceBLL
-        objInvestigation = New InvestigationBLL
-        objDoctorBLL = New DoctorBLL
         Try
 
             ' An empty FromDate, or one that does not parse as dd/MM/yyyy, falls back to today, so
@@ -241,7 +231,6 @@ Partial Class PFAjaxRequest
                         strHTML.AppendLine("<td>" & HtmlCellText(irwPaitent.Item("AdmitDate")) & "</td>")
                         ValidNo = ""
                         strHTML.AppendLine("<td></td>")
-                        Dim PtntNo As String = ""
                         strHTML.AppendLine("<td style='text-align: center;'>" & irwPaitent.Item("count") & "</td>")
                         ValidNo = ValidNo & "data-ptno='" & irwPaitent.Item("PTC_MOBILE") & "' "
                         ValidNo = ""

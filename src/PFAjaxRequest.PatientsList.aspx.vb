@@ -16,20 +16,13 @@ Partial Public Class PFAjaxRequest
     ''' </summary>
     Private Sub FB_GetPatientsList(ByVal FromDate As String, ByVal Type As String, ByVal OPD As String, ByVal Dept As String)
         Dim objFeed As New PatientFeedBackBLL
-        Dim ObjOP As New OutPatientBLL
-        Dim ObjApp As New AppointmentBLL
-        Dim ObjIP As New InPatientBLL
         Dim Dt As New DataTable
         Dim Dt2 As New DataTable
-        Dim Dt3 As New DataTable
         Dim htmlstr As New Text.StringBuilder
         Dim GenFun As New GenFunction
         Dim HospSet As HospitalSettingsDto
         Dim SetBLL As SettingsBLL
         Dim AdmitDate, consultedDate As Date
-        Dim Objref As New ReferenceBLL
-        Dim ObjInves As New InvestigationBLL
-        Dim ObjDR As New DoctorBLL
         Dim Custpath As String = ""
         Dim SlNo As Integer = 0
         SetBLL = New SettingsBLL
@@ -427,7 +420,6 @@ Partial Public Class PFAjaxRequest
                         Custpath = ""
 
                         htmlstr.AppendLine("<td></td>")
-                        Dim Status As String = ""
                         Custpath = Custpath & "data-ptno='" & Roww("PT_NO") & "' "
 
                         Custpath = ""
@@ -448,7 +440,6 @@ Partial Public Class PFAjaxRequest
 
             ' count collects each summary figure in turn and becomes the total at the end.
             Dim count As Integer = 0
-            Dim PtNo As String = ""
             Dim DtPending As New DataTable
             Dim DtAll As New DataTable
             ' Both lists use the same user, date pair and type; only the fifth argument differs,

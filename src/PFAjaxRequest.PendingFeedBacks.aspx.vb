@@ -14,11 +14,8 @@ Partial Public Class PFAjaxRequest
     Private Sub FB_GetPendingFeedBacksForCancel(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional ByVal PatientId As String = "", Optional ByVal Flag As String = "", Optional ByVal Mode As String = "")
         Dim objGenFunction As New GenFunction
         Dim objFB As New PatientFeedBackBLL
-        Dim objOp As New OutPatientBLL, objAppointt As New AppointmentBLL
-        Dim dt As New DataTable
         Dim dtFeedBack As New DataTable
         Dim sb As New StringBuilder
-        Dim rowstyle As String = ""
         Dim frDate As Date
         Dim tDate As Date
         Dim slNoFB As Integer = 0
@@ -26,9 +23,6 @@ Partial Public Class PFAjaxRequest
         Dim objPatient As New PatientBLL
         Dim objsetting As New SettingsBLL
         Dim HospSettings As New HospitalSettingsDto
-        Dim objRefBLL As New ReferenceBLL
-        Dim objInvBll As New InvestigationBLL
-        Dim objDocBll As New DoctorBLL
         Dim ObjBook As DataRow
 
 
@@ -146,7 +140,6 @@ Partial Public Class PFAjaxRequest
                     sb.AppendLine("<td>" & ObjBook.Item("fb_AdmnDate") & "</td>")
                     sb.AppendLine("<td>" & ObjBook.Item("fb_DiscDate") & "</td>")
                 End If
-                rowstyle = ""
                 ' The order sets precedence: a pending flag wins over the action and cancel flags.
                 If ObjBook.Item("fb_PendStatus") = "Y" Then
                     sb.AppendLine("<td><div class='Completed RowLegend'>Pending</div></td>")
@@ -162,7 +155,6 @@ Partial Public Class PFAjaxRequest
                 ' This hidden serial number is the row's feedback key, read alongside the tick box
                 ' in the same row.
                 sb.AppendLine("<td>   <input type ='hidden' id='hdnPfbSlNo' value='" & Server.HtmlEncode(ObjBook.Item("fb_pfbSlNo").ToString()) & "' /></td>")
-                rowstyle = ""
                 sb.AppendLine("</tr>")
             Next
 

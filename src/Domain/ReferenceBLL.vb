@@ -1,4 +1,0 @@
-Namespace Cylaza.Mediware.CAS.Domain
-    Public Class ReferenceBLL
-    End Class
-End Namespace
