@@ -17,7 +17,7 @@ Partial Class PFAjaxRequest
 #Region "Queue managment system"
     Dim objGenFun As GenFunction
 
-#Region "OP Search Refund"
+#Region "Department and Insurance Lists"
     Private Sub GetDepartment(ByVal mhCode As String, Optional ByVal sWord As String = "")
         Dim dtDepartments As New DataTable
         Dim sbDeps As New StringBuilder

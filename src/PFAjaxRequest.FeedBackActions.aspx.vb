@@ -23,10 +23,10 @@ Partial Class PFAjaxRequest
 
     Private Sub FB_GetActionPendingList(ByVal FromDate As String, Optional ByVal ToDate As String = "", Optional ByVal Type As String = "I", Optional Group As String = "", Optional ByVal chkActionPending As String = "")
         Dim genFun As New GenFunction
-        Dim ucIp As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
+        Dim hospitalSettings As Cylaza.Mediware.CAS.Core.HospitalSettingsDto
         Dim discPenBll As PatientFeedBackBLL = New PatientFeedBackBLL
         Dim sb = New System.Text.StringBuilder
-        Dim Dtdischg As DataTable = New DataTable
+        Dim dtFeedBack As DataTable = New DataTable
         Dim dtActionPend As DataTable = New DataTable
         Dim set_bll As SettingsBLL
         Dim sdate, ToDt As Date
@@ -35,7 +35,7 @@ Partial Class PFAjaxRequest
         iCount = 0
 
         set_bll = New SettingsBLL
-        ucIp = New HospitalSettingsDto
+        hospitalSettings = New HospitalSettingsDto
 
         Try
 
@@ -55,15 +55,15 @@ Partial Class PFAjaxRequest
                 End If
             End If
             If Not Group = "..Select.." Then
-                Dtdischg = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Replace(Group, "'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Replace(CStr(Session("UserCode")), "'", "''") & "'))> 0 ")
+                dtFeedBack = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Replace(Group, "'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Replace(CStr(Session("UserCode")), "'", "''") & "'))> 0 ")
                 dtActionPend = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Replace(Group, "'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Replace(CStr(Session("UserCode")), "'", "''") & "'))> 0 AND A.DISC_DATE is null")
             Else
-                Dtdischg = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Replace(CStr(Session("UserCode")), "'", "''") & "'))> 0 ")
+                dtFeedBack = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Replace(CStr(Session("UserCode")), "'", "''") & "'))> 0 ")
                 dtActionPend = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Replace(CStr(Session("UserCode")), "'", "''") & "'))> 0 AND A.DISC_DATE is null")
             End If
 
 
-            ucIp = set_bll.GetHospitalSettings
+            hospitalSettings = set_bll.GetHospitalSettings
 
             sb.AppendLine("<div id='DivDashBoardIP' class='LGShadow' >")
 
@@ -107,7 +107,7 @@ Partial Class PFAjaxRequest
             Dim currentdt = New DataTable
             Dim flag As Integer = 0
 
-            currentdt = Dtdischg
+            currentdt = dtFeedBack
 GetNext:
             For Each drRow As DataRow In currentdt.Select("[fb_PendStatus]='N' AND [fb_ActionStatus]='Y'")
                 With drRow
@@ -120,7 +120,7 @@ GetNext:
                     If IsDBNull(.Item("PATIENTPHOTO")) = True Then
                         sb.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                     Else
-                        sb.AppendLine("<img src='" & ucIp.WebImagePath & "/PatientPhoto/" & HtmlText(.Item("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                        sb.AppendLine("<img src='" & hospitalSettings.WebImagePath & "/PatientPhoto/" & HtmlText(.Item("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
                     sb.AppendLine(HtmlText(.Item("fb_AliasName").ToString.Replace(".", "")) & ". " & HtmlText(.Item("fb_PtName")) & "</td>")
 
@@ -198,14 +198,14 @@ GetNext:
             Dim Totval As Integer = 0
             Dim dtAction As New DataTable
             dtAction = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "", "", "", "")
-            Dtdischg = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "PAll", "", "", "")
+            dtFeedBack = discPenBll.GetFeedBackList(Session("UserCode"), sdate, ToDt, Type, "PAll", "", "", "")
             'Summary part
             sb.AppendLine("         <div id='DivRightSummary' class='LGShadow' >                  ")
             sb.AppendLine(" " & vbTab & "<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
             sb.AppendLine("      <!-- Summary Values and Notes -->                               ")
 
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            iCount = Dtdischg.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
+            iCount = dtFeedBack.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count
             Totval = Totval + iCount
             sb.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & iCount & "</div>")
             sb.AppendLine("         <div class='SummaryNote'>Pending Feedbacks</div>          ")
@@ -226,7 +226,7 @@ GetNext:
             sb.AppendLine("         <div class='SummaryNote'>Unverified Feedbacks</div>        ")
             sb.AppendLine("     </div>  ")
 
-            iCount = dtAction.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + Dtdischg.Select("[fb_CancStatus]='Y' AND [fb_ClosedStatus]='N'").Count
+            iCount = dtAction.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count + dtFeedBack.Select("[fb_CancStatus]='Y' AND [fb_ClosedStatus]='N'").Count
             Totval = Totval + iCount
 
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
@@ -234,7 +234,7 @@ GetNext:
             sb.AppendLine("         <div class='SummaryNote'>Cancelled Feedbacks</div>           ")
             sb.AppendLine("     </div> ")
 
-            iCount = dtAction.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count + Dtdischg.Select("[fb_ClosedStatus]='Y'").Count
+            iCount = dtAction.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count + dtFeedBack.Select("[fb_ClosedStatus]='Y'").Count
             Totval = Totval + iCount
 
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
@@ -259,16 +259,16 @@ GetNext:
     End Sub
 #End Region
 
-#Region "EMRInssertion"
+#Region "EMR Insertion"
     Private Sub EMR_EmployeeList(ByVal sWord As String)
-        Dim HousekeppingBLL As HouseKeepingBLL = New HouseKeepingBLL
+        Dim objHouseKeepingBLL As HouseKeepingBLL = New HouseKeepingBLL
         Dim dt As New DataTable
         Dim Builder = New System.Text.StringBuilder
         Try
 
             Dim str As String = "  AND EMPMASTER.EMC_NAME like '%" & sWord.ToUpper.Replace("'", "''") & "%'"
 
-            dt = HousekeppingBLL.GetEmployee("PF", "", str)
+            dt = objHouseKeepingBLL.GetEmployee("PF", "", str)
             If dt.Rows.Count > 0 Then
                 Builder.AppendLine("<Ul>")
             End If

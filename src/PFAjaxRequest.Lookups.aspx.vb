@@ -256,7 +256,7 @@ Partial Class PFAjaxRequest
 
 #End Region
 
-#Region "NEW FN"
+#Region " Taxes "
 
     Private Sub GetTaxes(ByVal sWord As String, ByVal ctrlId As String)
         Dim genFun As New GenFunction

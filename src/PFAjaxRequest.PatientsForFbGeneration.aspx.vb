@@ -8,7 +8,7 @@ Imports System.Web.UI
 
 Partial Class PFAjaxRequest
     Inherits System.Web.UI.Page
-#Region "--Frxmmd Rooms--"
+#Region "--Patients for Feedback Generation--"
 
     ''' <summary>
     ''' Writes one HTML table straight to the response, chosen by Type: "I" lists current
@@ -27,7 +27,7 @@ Partial Class PFAjaxRequest
         Dim dtInpatientList As New DataTable
         Dim strHTML As New System.Text.StringBuilder
         Dim objSettingsBLL As SettingsBLL
-        Dim ToDate As DateTime
+        Dim ListDate As DateTime
         Dim Count As Integer
         Dim Age As String
         Dim ValidNo As String = ""
@@ -38,13 +38,13 @@ Partial Class PFAjaxRequest
         Try
 
             ' An empty FromDate, or one that does not parse as dd/MM/yyyy, falls back to today, so
-            ' ToDate always holds a date before it is used in the filters. FromDate itself is
+            ' ListDate always holds a date before it is used in the filters. FromDate itself is
             ' still passed unchanged to the inpatient queries.
             If FromDate = "" Then
-                ToDate = DateTime.Today
+                ListDate = DateTime.Today
             Else
-                If Gen.ConvertToDate(FromDate, ToDate, "dd/MM/yyyy") = False Then
-                    ToDate = DateTime.Today
+                If Gen.ConvertToDate(FromDate, ListDate, "dd/MM/yyyy") = False Then
+                    ListDate = DateTime.Today
                 End If
             End If
 
@@ -56,12 +56,12 @@ Partial Class PFAjaxRequest
 
 
                 Case "I"
-                    ' ToDate is formatted with InvariantCulture so the text always matches the
+                    ' ListDate is formatted with InvariantCulture so the text always matches the
                     ' 'dd/MM/yyyy' mask of TO_DATE, whatever the server culture. The filter keeps
                     ' admissions on or before that day that have no discharge date and no status,
                     ' which means patients still admitted.
                     dtInpatientList = objPatientFeedBack.GetInPatientListFrontDesk(FromDate, _
-                                                "AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & ToDate.ToString("dd/MM/yyyy", _
+                                                "AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & ListDate.ToString("dd/MM/yyyy", _
                                                  System.Globalization.CultureInfo.InvariantCulture) _
                                                 & "',  'dd/MM/yyyy') AND IPADMISS.IPD_DISC is null AND IPADMISS.IPC_STATUS is null")
                     strHTML.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
@@ -161,10 +161,10 @@ Partial Class PFAjaxRequest
 
                 Case "D"
                     ' The discharge filter needs a request status of 'Y' and a DISREQUESTDETL row
-                    ' whose request day, taken by TRUNC, equals ToDate exactly. Unlike "I", it
+                    ' whose request day, taken by TRUNC, equals ListDate exactly. Unlike "I", it
                     ' does not test the discharge date or the admission date.
                     dtInpatientList = objPatientFeedBack.GetInPatientListFrontDesk(FromDate, _
-                                                "AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & ToDate.ToString("dd/MM/yyyy", _
+                                                "AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & ListDate.ToString("dd/MM/yyyy", _
                                                  System.Globalization.CultureInfo.InvariantCulture) _
                                                 & "',  'dd/MM/yyyy')) ")
                     strHTML.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
@@ -250,7 +250,7 @@ Partial Class PFAjaxRequest
 
                 Case "O"
                     ' The outpatient list is always for the database's current day (sysdate).
-                    ' FromDate and ToDate do not affect it.
+                    ' FromDate and ListDate do not affect it.
                     dtOutpatientListWaiting = objPatientFeedBack.GetOutPatientList(" AND TRUNC(visitdetl.vsd_date) = trunc(sysdate)", "")
                     strHTML.AppendLine(" <div id='DivDashBoardApp' class='LGShadow' style='height: 408px;width:100%;'>")
                     strHTML.AppendLine("    <h1>Outpatients List</h1>")

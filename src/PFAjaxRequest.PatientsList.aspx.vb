@@ -440,12 +440,12 @@ Partial Public Class PFAjaxRequest
 
             ' count collects each summary figure in turn and becomes the total at the end.
             Dim count As Integer = 0
-            Dim DtPending As New DataTable
             Dim DtAll As New DataTable
+            Dim DtPending As New DataTable
             ' Both lists use the same user, date pair and type; only the fifth argument differs,
             ' empty here and "PAll" below, and the summary counts depend on that split.
-            DtPending = objFeed.GetFeedBackList(Session("UserCode"), AdmitDate, consultedDate, Type, "", "", "", "")
-            DtAll = objFeed.GetFeedBackList(Session("UserCode"), AdmitDate, consultedDate, Type, "PAll", "", "", "")
+            DtAll = objFeed.GetFeedBackList(Session("UserCode"), AdmitDate, consultedDate, Type, "", "", "", "")
+            DtPending = objFeed.GetFeedBackList(Session("UserCode"), AdmitDate, consultedDate, Type, "PAll", "", "", "")
 
             htmlstr.AppendLine("         <div id='DivRightSummary' class='LGShadow' >                  ")
             htmlstr.AppendLine(" 	<h1 style='margin-top: 0px;'>Summary Information</h1>             ")
@@ -453,21 +453,21 @@ Partial Public Class PFAjaxRequest
             htmlstr.AppendLine("     <div class='SummaryMain'>                                        ")
             ' Pending is taken from the "PAll" list only, counting rows that are neither cancelled
             ' nor closed.
-            Dim TotCount As Integer = DtAll.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count()
+            Dim TotCount As Integer = DtPending.Select("[fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count()
             count = count + TotCount
             htmlstr.AppendLine("     	<div class='SummaryCount'>" & TotCount & "</div>")
             htmlstr.AppendLine("         <div class='SummaryNote'>Pending Feedbacks</div>          ")
             htmlstr.AppendLine("     </div>")
             ' Verified and unverified come from the plain list only; unverified also requires the
             ' pending flag to be 'N'.
-            TotCount = DtPending.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count()
+            TotCount = DtAll.Select("[fb_ActionStatus]='Y' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count()
             count = count + TotCount
             htmlstr.AppendLine("     <div class='SummaryMain'>                                        ")
             htmlstr.AppendLine("     	<div class='SummaryCount'>" & TotCount & "</div>")
             htmlstr.AppendLine("         <div class='SummaryNote'>Verified Feedbacks</div>        ")
             htmlstr.AppendLine("     </div>")
 
-            TotCount = DtPending.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count()
+            TotCount = DtAll.Select("[fb_ActionStatus]='N' AND [fb_PendStatus]='N' AND [fb_CancStatus]='N' AND [fb_ClosedStatus]='N'").Count()
             count = count + TotCount
             htmlstr.AppendLine("      <div class='SummaryMain'>                                       ")
             htmlstr.AppendLine("     	<div class='SummaryCount'>" & TotCount & "</div> ")
@@ -476,7 +476,7 @@ Partial Public Class PFAjaxRequest
             ' Cancelled adds cancelled rows from the plain list that are neither pending nor
             ' closed to cancelled, non-closed rows from the "PAll" list, so both tables feed this
             ' one figure.
-            TotCount = DtPending.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count() + DtAll.Select("[fb_CancStatus]='Y' AND [fb_ClosedStatus]='N'").Count()
+            TotCount = DtAll.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count() + DtPending.Select("[fb_CancStatus]='Y' AND [fb_ClosedStatus]='N'").Count()
             count = count + TotCount
             htmlstr.AppendLine("     <div class='SummaryMain'>                                        ")
             htmlstr.AppendLine("     	<div class='SummaryCount'>" & TotCount & "</div>")
@@ -484,7 +484,7 @@ Partial Public Class PFAjaxRequest
             htmlstr.AppendLine("     </div> ")
             ' Closed is built the same way: closed rows from the plain list that are not pending,
             ' plus every closed row from the "PAll" list.
-            TotCount = DtPending.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count() + DtAll.Select("[fb_ClosedStatus]='Y'").Count()
+            TotCount = DtAll.Select("[fb_ClosedStatus]='Y' AND [fb_PendStatus]='N'").Count() + DtPending.Select("[fb_ClosedStatus]='Y'").Count()
             count = count + TotCount
             htmlstr.AppendLine("     <div class='SummaryMain'>                                        ")
             htmlstr.AppendLine("     	<div class='SummaryCount'>" & TotCount & "</div>")
